@@ -1,0 +1,5 @@
+Partial Class galnenexDataSet
+
+    Partial Public Class IgnoreDataTable
+    End Class
+End Class
