@@ -141,6 +141,8 @@ Partial Public Class frmWinForm
         'WebView events
         AddHandler m_WebView.FaviconChanged, AddressOf m_WebView_FaviconChanged
         AddHandler m_WebView.ConsoleMessage, AddressOf m_WebView_ConsoleMessage
+        AddHandler m_WebView.TitleChanged, AddressOf m_WebView_TitleChanged
+
         'Certificate errors
         AddHandler m_WebView.CertificateError, AddressOf m_WebView_CertificateErrorHandler
 
@@ -180,6 +182,27 @@ Partial Public Class frmWinForm
         IgnoreAdapter.Fill(IgnoreDataTable)
         UserIgnoreAdapter.Fill(UserIgnoreDataTable)
     End Sub
+
+    ''' <summary>
+    ''' Records a visit in VisitedSites: an address already in the log counts once more, a new one is
+    ''' added; either way with the date of this visit.
+    ''' </summary>
+    Private Sub SaveVisitedAddress(ByVal sUrl As String, ByVal sDescription As String)
+        Dim row As galnenexDataSet.VisitedSitesRow = tb.FirstOrDefault(Function(r) Not r.IsAddressNull AndAlso r.Address = sUrl)
+        If row Is Nothing Then
+            row = tb.NewVisitedSitesRow()
+            row.Address = sUrl
+            row.Qty = 0
+            row.Description = sDescription
+            row.Domain = CleanAddress(sUrl).Split("/"c)(0)
+            row.Zoom = 100
+            tb.AddVisitedSitesRow(row)
+        End If
+        row.Qty += 1
+        row.Date__ = Now
+        adapt.Update(tb)
+    End Sub
+
 #End Region
 
 #Region "Events (extended)"
