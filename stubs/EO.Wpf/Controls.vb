@@ -1,0 +1,374 @@
+' Stand-in for the EO.Wpf control library (outside code that no registry serves): each control is a
+' subclass of the WPF control of the same role, with the members that the program's XAML and code use.
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Controls.Primitives
+Imports System.Windows.Markup
+Imports System.Windows.Media
+
+<Assembly: XmlnsDefinition("http://schemas.eowebsoft.com/2009/xaml/presentation", "EO.Wpf")>
+<Assembly: XmlnsDefinition("http://schemas.eowebsoft.com/2009/xaml/presentation", "EO.Wpf.Primitives")>
+
+Namespace EO.Wpf
+    Public Enum TabItemOverflowStrategy
+        Scroll
+        Shrink
+        Wrap
+        Clip
+    End Enum
+
+    Public Class NewItemRequestedEventArgs
+        Inherits RoutedEventArgs
+
+        Public Sub New(ByVal routedEvent As RoutedEvent)
+            MyBase.New(routedEvent)
+        End Sub
+
+        ''' <summary>The item that the handler hands to the tab control as the new tab.</summary>
+        Public Property DataItem As Object
+    End Class
+
+    Public Class ItemCloseEventArgs
+        Inherits RoutedEventArgs
+
+        Public Sub New(ByVal routedEvent As RoutedEvent, ByVal item As Object)
+            MyBase.New(routedEvent)
+            Me.Item = item
+        End Sub
+
+        Public ReadOnly Property Item As Object
+        Public Property Cancel As Boolean
+    End Class
+
+    Public Delegate Sub NewItemRequestedEventHandler(ByVal sender As Object, ByVal e As NewItemRequestedEventArgs)
+    Public Delegate Sub ItemCloseEventHandler(ByVal sender As Object, ByVal e As ItemCloseEventArgs)
+
+    Public Class TabControl
+        Inherits System.Windows.Controls.TabControl
+
+        Public Shared ReadOnly NewItemRequestedEvent As RoutedEvent =
+            EventManager.RegisterRoutedEvent("NewItemRequested", RoutingStrategy.Bubble, GetType(NewItemRequestedEventHandler), GetType(TabControl))
+        Public Shared ReadOnly PreviewItemCloseEvent As RoutedEvent =
+            EventManager.RegisterRoutedEvent("PreviewItemClose", RoutingStrategy.Tunnel, GetType(ItemCloseEventHandler), GetType(TabControl))
+
+        Public Custom Event NewItemRequested As NewItemRequestedEventHandler
+            AddHandler(value As NewItemRequestedEventHandler)
+                [AddHandler](NewItemRequestedEvent, value)
+            End AddHandler
+            RemoveHandler(value As NewItemRequestedEventHandler)
+                [RemoveHandler](NewItemRequestedEvent, value)
+            End RemoveHandler
+            RaiseEvent(sender As Object, e As NewItemRequestedEventArgs)
+                [RaiseEvent](e)
+            End RaiseEvent
+        End Event
+
+        Public Custom Event PreviewItemClose As ItemCloseEventHandler
+            AddHandler(value As ItemCloseEventHandler)
+                [AddHandler](PreviewItemCloseEvent, value)
+            End AddHandler
+            RemoveHandler(value As ItemCloseEventHandler)
+                [RemoveHandler](PreviewItemCloseEvent, value)
+            End RemoveHandler
+            RaiseEvent(sender As Object, e As ItemCloseEventArgs)
+                [RaiseEvent](e)
+            End RaiseEvent
+        End Event
+
+        Public Property TabItemOverflowStrategy As TabItemOverflowStrategy
+
+        ''' <summary>The header strip of the tabs, once the template is applied.</summary>
+        Public ReadOnly Property HeaderElement As FrameworkElement
+            Get
+                Return TryCast(GetTemplateChild("HeaderPanel"), FrameworkElement)
+            End Get
+        End Property
+
+        ''' <summary>Asks the handlers for a new tab and selects the item they hand back.</summary>
+        Public Function RequestNewItem() As Object
+            Dim e As New NewItemRequestedEventArgs(NewItemRequestedEvent)
+            [RaiseEvent](e)
+            Return e.DataItem
+        End Function
+
+        ''' <summary>Closes a tab unless a PreviewItemClose handler cancels it.</summary>
+        Public Function CloseItem(ByVal item As Object) As Boolean
+            Dim e As New ItemCloseEventArgs(PreviewItemCloseEvent, item)
+            [RaiseEvent](e)
+            Return Not e.Cancel
+        End Function
+    End Class
+
+    Public Class TabItem
+        Inherits System.Windows.Controls.TabItem
+    End Class
+
+    Public Class WindowChrome
+        Inherits ContentControl
+
+        Public Property GlassFrameThickness As Thickness
+        Public Property EnableGlass As Boolean
+    End Class
+
+    Public Class BareButton
+        Inherits System.Windows.Controls.Button
+    End Class
+
+    Public Class BitmapButton
+        Inherits System.Windows.Controls.Button
+
+        Public Property Source As ImageSource
+    End Class
+
+    Public Class Button
+        Inherits System.Windows.Controls.Button
+    End Class
+
+    Public Class CheckBox
+        Inherits System.Windows.Controls.CheckBox
+
+        Public Shared ReadOnly CheckStateChangedEvent As RoutedEvent =
+            EventManager.RegisterRoutedEvent("CheckStateChanged", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(CheckBox))
+
+        Public Custom Event CheckStateChanged As RoutedEventHandler
+            AddHandler(value As RoutedEventHandler)
+                [AddHandler](CheckStateChangedEvent, value)
+            End AddHandler
+            RemoveHandler(value As RoutedEventHandler)
+                [RemoveHandler](CheckStateChangedEvent, value)
+            End RemoveHandler
+            RaiseEvent(sender As Object, e As RoutedEventArgs)
+                [RaiseEvent](e)
+            End RaiseEvent
+        End Event
+
+        Protected Overrides Sub OnChecked(e As RoutedEventArgs)
+            MyBase.OnChecked(e)
+            [RaiseEvent](New RoutedEventArgs(CheckStateChangedEvent, Me))
+        End Sub
+
+        Protected Overrides Sub OnUnchecked(e As RoutedEventArgs)
+            MyBase.OnUnchecked(e)
+            [RaiseEvent](New RoutedEventArgs(CheckStateChangedEvent, Me))
+        End Sub
+    End Class
+
+    Public Class RadioButton
+        Inherits System.Windows.Controls.RadioButton
+    End Class
+
+    Public Class Calendar
+        Inherits System.Windows.Controls.Calendar
+
+        Public Shadows Event SelectedDateChanged As RoutedEventHandler
+
+        Protected Overrides Sub OnSelectedDatesChanged(e As SelectionChangedEventArgs)
+            MyBase.OnSelectedDatesChanged(e)
+            RaiseEvent SelectedDateChanged(Me, New RoutedEventArgs())
+        End Sub
+    End Class
+
+    Public Class Menu
+        Inherits System.Windows.Controls.Menu
+    End Class
+
+    Public Class MenuItem
+        Inherits System.Windows.Controls.MenuItem
+    End Class
+
+    Public Class SplitView
+        Inherits Grid
+
+        Public Shared ReadOnly SplitterPositionChangedEvent As RoutedEvent =
+            EventManager.RegisterRoutedEvent("SplitterPositionChanged", RoutingStrategy.Bubble, GetType(RoutedEventHandler), GetType(SplitView))
+
+        Public Custom Event SplitterPositionChanged As RoutedEventHandler
+            AddHandler(value As RoutedEventHandler)
+                [AddHandler](SplitterPositionChangedEvent, value)
+            End AddHandler
+            RemoveHandler(value As RoutedEventHandler)
+                [RemoveHandler](SplitterPositionChangedEvent, value)
+            End RemoveHandler
+            RaiseEvent(sender As Object, e As RoutedEventArgs)
+                [RaiseEvent](e)
+            End RaiseEvent
+        End Event
+
+        Private m_position As Double
+
+        ''' <summary>The width of the first view; setting it raises SplitterPositionChanged.</summary>
+        Public Property SplitterPosition As Double
+            Get
+                Return m_position
+            End Get
+            Set(value As Double)
+                m_position = value
+                [RaiseEvent](New RoutedEventArgs(SplitterPositionChangedEvent, Me))
+            End Set
+        End Property
+
+        Public Property SplitterWidth As Double
+        Public Property View1 As Object
+        Public Property View2 As Object
+        Public Property View1Width As GridLength
+        Public Property View2Width As GridLength
+    End Class
+
+    ''' <summary>A view of a dock container: it holds dock items, one of them selected.</summary>
+    Public Class DockView
+        Inherits System.Windows.Controls.TabControl
+
+        Public Property SelectedItemIndex As Integer
+            Get
+                Return SelectedIndex
+            End Get
+            Set(value As Integer)
+                SelectedIndex = value
+            End Set
+        End Property
+    End Class
+
+    Public Class DockItem
+        Inherits System.Windows.Controls.TabItem
+
+        Public Property ItemId As String
+        Public Property Title As String
+
+        ''' <summary>Takes the item out of the view that holds it.</summary>
+        Public Sub Close()
+            Dim view = TryCast(Parent, ItemsControl)
+            If view IsNot Nothing Then view.Items.Remove(Me)
+        End Sub
+    End Class
+
+    Public Class DockItemNeededEventArgs
+        Inherits EventArgs
+
+        Public Sub New(ByVal itemId As String)
+            Me.ItemId = itemId
+        End Sub
+
+        Public ReadOnly Property ItemId As String
+        ''' <summary>The item that the handler makes for ItemId.</summary>
+        Public Property Item As DockItem
+    End Class
+
+    ''' <summary>Holds dock items by id; an item asked for that it does not hold yet is made by the ItemNeeded handler.</summary>
+    Public Class DockContainer
+        Inherits ContentControl
+
+        Private ReadOnly m_items As New Dictionary(Of String, DockItem)
+
+        Public Event ItemNeeded As EventHandler(Of DockItemNeededEventArgs)
+
+        Public Function GetItemById(ByVal id As String) As DockItem
+            Dim item As DockItem = Nothing
+            m_items.TryGetValue(id, item)
+            Return item
+        End Function
+
+        Public Function ActivateItem(ByVal id As String) As DockItem
+            Dim item As DockItem = GetItemById(id)
+            If item Is Nothing Then
+                Dim e As New DockItemNeededEventArgs(id)
+                RaiseEvent ItemNeeded(Me, e)
+                item = e.Item
+                If item Is Nothing Then Return Nothing
+                item.ItemId = id
+                m_items(id) = item
+            End If
+            Dim view = TryCast(item.Parent, Selector)
+            If view IsNot Nothing Then view.SelectedItem = item
+            Return item
+        End Function
+    End Class
+
+    Public NotInheritable Class ThemeManager
+        Private Sub New()
+        End Sub
+
+        Public Shared Property AppTheme As String
+    End Class
+
+    Public NotInheritable Class UIElementHelper
+        Private Sub New()
+        End Sub
+
+        ''' <summary>Finds a named element below the given one, in its visual tree or its template.</summary>
+        Public Shared Function GetVisualChild(ByVal parent As DependencyObject, ByVal name As String) As Object
+            If parent Is Nothing Then Return Nothing
+            For i As Integer = 0 To VisualTreeHelper.GetChildrenCount(parent) - 1
+                Dim child As DependencyObject = VisualTreeHelper.GetChild(parent, i)
+                Dim element = TryCast(child, FrameworkElement)
+                If element IsNot Nothing AndAlso element.Name = name Then Return child
+                Dim found As Object = GetVisualChild(child, name)
+                If found IsNot Nothing Then Return found
+            Next
+            Dim control = TryCast(parent, Control)
+            If control IsNot Nothing AndAlso control.Template IsNot Nothing Then
+                Return control.Template.FindName(name, control)
+            End If
+            Return Nothing
+        End Function
+    End Class
+
+    ''' <summary>The licence entry point: no key unlocks anything in the stand-in.</summary>
+    Public NotInheritable Class Runtime
+        Private Sub New()
+        End Sub
+
+        Public Shared Sub AddLicense(ByVal key As String)
+        End Sub
+    End Class
+End Namespace
+
+Namespace EO.Wpf.Primitives
+    Public Class TabStripPanel
+        Inherits WrapPanel
+    End Class
+End Namespace
+
+Namespace EO.Wpf.Dock.Docking
+    Friend Class NamespaceAnchor
+    End Class
+End Namespace
+
+Namespace EO.Wpf.Localization
+    Public MustInherit Class Locale
+        Public MustOverride ReadOnly Property Name As String
+    End Class
+
+    Public Class LocaleZhCN
+        Inherits Locale
+        Public Overrides ReadOnly Property Name As String = "zh-CN"
+    End Class
+
+    Public Class LocaleZhTW
+        Inherits Locale
+        Public Overrides ReadOnly Property Name As String = "zh-TW"
+    End Class
+
+    Public Class LocaleRu
+        Inherits Locale
+        Public Overrides ReadOnly Property Name As String = "ru"
+    End Class
+
+    Public Class LocaleEn
+        Inherits Locale
+        Public Overrides ReadOnly Property Name As String = "en"
+    End Class
+
+    Public Class LocaleJa
+        Inherits Locale
+        Public Overrides ReadOnly Property Name As String = "ja"
+    End Class
+End Namespace
+
+Namespace EO.WebBrowser.Wpf
+    ''' <summary>A WPF element that holds a WebView.</summary>
+    Public Class WebControl
+        Inherits ContentControl
+
+        Public Property WebView As EO.WebBrowser.WebView = New EO.WebBrowser.WebView
+    End Class
+End Namespace
