@@ -84,7 +84,7 @@ Public Class App
     End Sub
 
     Private Sub VisibleMode(mImportFileName As String)
-        Dim thrdVisibleMode As New Threading.Thread(AddressOf VisibleModeThread)
+        Dim thrdVisibleMode As New System.Threading.Thread(AddressOf VisibleModeThread)
         thrdVisibleMode.Start()
         NewMainWindow(mImportFileName)
     End Sub

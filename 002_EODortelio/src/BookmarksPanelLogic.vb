@@ -266,7 +266,7 @@ Public Class BookmarksPanelLogic
     ''' </summary>
     Public Sub AddSiteToBookmarks(ByVal webControl As WebControlEx)
         If String.IsNullOrEmpty(webControl.WebView.Url) Then
-            MessageBoxTimeOut(IntPtr.Zero, "Please enter URL", App.Name, 262192, 0, 1000)
+            Win32API.MessageBoxTimeOut(IntPtr.Zero, "Please enter URL", App.Name, 262192, 0, 1000)
             Exit Sub
         End If
 
@@ -310,9 +310,9 @@ Public Class BookmarksPanelLogic
         ' Only a real insert counts as added; an existing URL returns 0 from Add.
         If nInserted > 0 Then
             App.Instance.m_bookmarksLogic.GetBookmarks()
-            MessageBoxTimeOut(IntPtr.Zero, "Added to bookmarks", App.Name, 262208, 0, 1000)
+            Win32API.MessageBoxTimeOut(IntPtr.Zero, "Added to bookmarks", App.Name, 262208, 0, 1000)
         Else
-            MessageBoxTimeOut(IntPtr.Zero, "Exists in bookmarks", App.Name, 64, 0, 1000)
+            Win32API.MessageBoxTimeOut(IntPtr.Zero, "Exists in bookmarks", App.Name, 64, 0, 1000)
         End If
 
     End Sub

@@ -112,8 +112,8 @@ Partial Public Class MainWindow
     Dim m_displayHostDomain As Boolean
     Dim m_magicCopyTimer As System.Windows.Forms.Timer
     Private m_quotePage As WebPage
-    Private WithEvents m_hyperTouchWindow As HypertouchArea
-    Private WithEvents m_referencesWindow As ReferencesWindow
+    Friend WithEvents m_hyperTouchWindow As HypertouchArea
+    Friend WithEvents m_referencesWindow As ReferencesWindow
     Private WithEvents Menu1 As EO.Wpf.Menu
     Private m_popupLoadingStatusShouldBeVisible As Boolean
     Dim WithEvents m_addressBox As AddressListBoxPopup
@@ -165,12 +165,6 @@ Partial Public Class MainWindow
     Private m_s_SearchString1 As String
     Private m_s_SearchString2 As String
 
-    Friend WithEvents Grid1 As Grid
-    Friend WithEvents mainWinChrome As EO.Wpf.WindowChrome
-    Friend WithEvents mainTabs As EO.Wpf.TabControl
-    Friend WithEvents PopUpInputFields As Sgml.NonTopmostPopup
-    Friend WithEvents ListInputFields As System.Windows.Controls.ListBox
-    Friend WithEvents PopUpStatus As System.Windows.Controls.Primitives.Popup
 
     Private Sub HideBookmarksPanel()
 
@@ -522,13 +516,13 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Public Function GetWebView() As EO.WebBrowser.WebView
+    Public Function GetWebView() As EO.WebBrowser.WebView Implements IMyWindow.GetWebView
 
         Return m_CurPage.WebView
 
     End Function
 
-    Public Function GetWebControl() As WebControlEx
+    Public Function GetWebControl() As WebControlEx Implements IMyWindow.GetWebControl
 
         Return m_CurPage.WebControl
 

@@ -18,7 +18,7 @@ Public Class BrowserStateTaskChangeScrollBarsPositions
 
     Public Overrides Sub DoJob(ByRef saveParams As AutoSaveParams)
         ' Only the first tab with a matching Idx changes. With no match, nothing changes.
-        For Each tab In saveParams.tabs
+        For Each tab As SavedTab In saveParams.tabs
             If tab.Idx = m_param.index Then
                 tab.ScrollX = m_param.ScrollX
                 tab.ScrollY = m_param.ScrollY
@@ -40,7 +40,7 @@ Public Class BrowserStateTaskChangeUrl
     End Sub
 
     Public Overrides Sub DoJob(ByRef saveParams As AutoSaveParams)
-        For Each tab In saveParams.tabs
+        For Each tab As SavedTab In saveParams.tabs
             If tab.Idx = m_param.index Then
                 tab.Url = m_param.newUrl
                 Exit For
@@ -61,7 +61,7 @@ Public Class BrowserStateTaskChangeZoom
     End Sub
 
     Public Overrides Sub DoJob(ByRef saveParams As AutoSaveParams)
-        For Each tab In saveParams.tabs
+        For Each tab As SavedTab In saveParams.tabs
             If tab.Idx = m_param.index Then
                 tab.ZoomFactor = m_param.zoom
                 Exit For
@@ -86,7 +86,7 @@ Public Class BrowserStateTaskClosePage
     ''' tabs 0,1,2, closing 1 leaves 0,1. An index past the end only shifts.
     ''' </summary>
     Public Overrides Sub DoJob(ByRef saveParams As AutoSaveParams)
-        For Each tab In saveParams.tabs
+        For Each tab As SavedTab In saveParams.tabs
             If tab.Idx > m_index Then
                 tab.Idx = tab.Idx - 1
             End If

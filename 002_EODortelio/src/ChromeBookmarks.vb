@@ -29,7 +29,7 @@ Public Class ChromeBookmarks
         Dim result As List(Of String) = New List(Of String)()
         ' Only the Default profile of each folder whose name starts with "Chrome" is checked.
         Dim modDirs As IEnumerable(Of String) = Directory.EnumerateDirectories(path, "Chrome*")
-        For Each str In modDirs
+        For Each str As String In modDirs
             Dim fileName As String = str + "\User Data\Default\Bookmarks"
             If (File.Exists(fileName)) Then
                 result.Add(fileName)

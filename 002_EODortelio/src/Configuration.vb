@@ -137,7 +137,7 @@ Public Class Configuration
             sw.WriteLine(sLine)
             sw.WriteLine(Space(4) & "<br></br>")
 
-            For Each tab In tabs
+            For Each tab As SavedTab In tabs
                 ' Escaping & keeps the URL well-formed XML, and InnerText gives back the original
                 ' on import.
                 sLine = Space(4) & "<a href=" & Chr(34) & tab.Url.Replace("&", "&amp;") & Chr(34) & ">" & tab.Url.Replace("&", "&amp;") & "</a>" & Space(4) & "<br></br>"
@@ -186,7 +186,7 @@ Public Class Configuration
 
             sw.WriteLine("</GI>")
 
-            For Each tab In tabs
+            For Each tab As SavedTab In tabs
                 sw.WriteLine("<N>")
 
                 sw.WriteLine(Space(4) & "<Z>" & tab.ZoomFactor & "</Z>")

@@ -353,19 +353,19 @@ Public Class HypertouchArea
     Public Sub AttachView2(splitView As SplitView)
         splitView.View2 = m_grid
     End Sub
-    Sub CommonQuoteCopy(ByVal webView As EO.WebBrowser.WebView)
+    Sub CommonQuoteCopy(ByVal webView As EO.WebBrowser.WebView) Implements IMyWindow.CommonQuoteCopy
         RaiseEvent QuoteReferencesEvent(Me.m_ui, webView)
     End Sub
-    Function GetWebControl() As WebControlEx
+    Function GetWebControl() As WebControlEx Implements IMyWindow.GetWebControl
         Return Me.m_webControl
     End Function
-    Public Function GetWebView() As EO.WebBrowser.WebView
+    Public Function GetWebView() As EO.WebBrowser.WebView Implements IMyWindow.GetWebView
         Return m_webControl.WebView
     End Function
-    Function IsUseImages() As Boolean
+    Function IsUseImages() As Boolean Implements IMyWindow.IsUseImages
         Return MainWindow.m_useImages
     End Function
-    Public Sub MagicCopy(ByVal source As String)
+    Public Sub MagicCopy(ByVal source As String) Implements IMyWindow.MagicCopy
         Me.m_mainWindow.MagicCopy(source)
     End Sub
     Private Sub MouseEnterHandler(sender As Object, e As EventArgs)
@@ -375,7 +375,7 @@ Public Class HypertouchArea
         ' New-window requests are handed to NewPage subscribers as a target URL.
         RaiseEvent NewPage(e.TargetUrl)
     End Sub
-    Public Sub OpenImageInNewTab(ByVal imageURL As String)
+    Public Sub OpenImageInNewTab(ByVal imageURL As String) Implements IMyWindow.OpenImageInNewTab
         m_mainWindow.OpenImageInNewTab(imageURL)
     End Sub
 
@@ -383,13 +383,13 @@ Public Class HypertouchArea
         m_label.Content = text
     End Sub
 
-    Public Function IsMagicCopyEnabled() As Boolean
+    Public Function IsMagicCopyEnabled() As Boolean Implements IMyWindow.IsMagicCopyEnabled
         Return m_mainWindow.IsMagicCopyEnabled()
     End Function
-    Public Sub ResumeMagicCopyTimer()
+    Public Sub ResumeMagicCopyTimer() Implements IMyWindow.ResumeMagicCopyTimer
         m_mainWindow.ResumeMagicCopyTimer()
     End Sub
-    Public Sub TemporarilyStopMagicCopyTimer()
+    Public Sub TemporarilyStopMagicCopyTimer() Implements IMyWindow.TemporarilyStopMagicCopyTimer
         m_mainWindow.TemporarilyStopMagicCopyTimer()
     End Sub
 

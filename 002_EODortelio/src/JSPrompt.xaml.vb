@@ -35,4 +35,13 @@ Partial Public Class JSPrompt
         End Set
     End Property
 
+    Private Sub btnOK_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Me.DialogResult = True
+    End Sub
+
+    Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Me.DialogResult = False
+    End Sub
+
+
 End Class

@@ -304,7 +304,7 @@ Partial Public Class MainWindow
         m_TooltipsVisible = GlobalVariables.g_boDisplayTextDescriptionsUnderButtons
     End Sub
 
-    Public Sub TemporarilyStopMagicCopyTimer()
+    Public Sub TemporarilyStopMagicCopyTimer() Implements IMyWindow.TemporarilyStopMagicCopyTimer
         m_magicCopyTimer.Enabled = False
     End Sub
 

@@ -357,7 +357,7 @@ Partial Public Class MainWindow
 
     Private Sub mnuDebugUI_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
 
-        WebView.ShowDebugUI()
+        m_CurPage.WebView.ShowDebugUI()
 
     End Sub
 

@@ -79,8 +79,8 @@ Partial Public Class MainWindow : Inherits System.Windows.Window : Implements IM
                 m_CurPage.WebView.SetFocus()
             End If
         End If
-        Dim myThread As Threading.Thread = New Threading.Thread(AddressOf LoadCompletedThread)
-        myThread.Priority = Threading.ThreadPriority.Lowest
+        Dim myThread As System.Threading.Thread = New System.Threading.Thread(AddressOf LoadCompletedThread)
+        myThread.Priority = System.Threading.ThreadPriority.Lowest
         myThread.Start(sender)
 
     End Sub

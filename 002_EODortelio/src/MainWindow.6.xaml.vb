@@ -16,7 +16,7 @@ Partial Public Class MainWindow
     Inherits System.Windows.Window
     Implements IMyWindow
 
-    Private Delegate Sub WindowInitialisedEventHandler()
+    Public Delegate Sub WindowInitialisedEventHandler()
 
 End Class 'MainWindow
 

@@ -224,7 +224,7 @@ Partial Public Class MainWindow
     End Sub
 #End Region
 
-    Public Function IsMagicCopyEnabled() As Boolean
+    Public Function IsMagicCopyEnabled() As Boolean Implements IMyWindow.IsMagicCopyEnabled
         Dim boResult As Boolean = False
 
         If m_magicCopyTimer IsNot Nothing Then
@@ -234,7 +234,7 @@ Partial Public Class MainWindow
         Return boResult
     End Function
 
-    Public Function IsUseImages() As Boolean
+    Public Function IsUseImages() As Boolean Implements IMyWindow.IsUseImages
         Return m_useImages
     End Function
 
@@ -412,7 +412,7 @@ Partial Public Class MainWindow
         Dim page As WebPage = EmptyTab.Page
 
         With page.WebView
-            .ZoomLevel = 1.0
+            .ZoomFactor = 1.0
             .SetScrollOffset(0, 0)
         End With
 
@@ -479,7 +479,7 @@ Partial Public Class MainWindow
         End If
 
         With EmptyTab.Page.WebView
-            .ZoomLevel = 1.0
+            .ZoomFactor = 1.0
             .SetScrollOffset(0, 0)
         End With
 
@@ -589,8 +589,8 @@ Partial Public Class MainWindow
             Dim webViewer As WebViewItem = AddTab(tab.Url, Nothing, True)
 
             With webViewer.Page.WebView
-                ' ZoomFactor is in percent: 100 gives ZoomLevel 1.0 and 150 gives 1.5.
-                .ZoomLevel = tab.ZoomFactor / 100
+                ' A saved ZoomFactor is in percent: 100 gives the view 1.0 and 150 gives 1.5.
+                .ZoomFactor = tab.ZoomFactor / 100
                 Dim savedLoading As LastSavedLoading = New LastSavedLoading()
                 savedLoading.SetScrollOffsets(webViewer.Page.WebView, tab.ScrollX, tab.ScrollY)
             End With
@@ -607,7 +607,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Public Sub LoadTabsSlowly(pTabs As Collection(Of SavedTab), closeExistingPages As Boolean, delay As Integer)
         m_slowlyLoadedTabs = New Collection(Of SavedTab)
-        For Each tab In pTabs
+        For Each tab As SavedTab In pTabs
             m_slowlyLoadedTabs.Add(tab)
         Next
         If closeExistingPages = True Then
@@ -649,7 +649,7 @@ Partial Public Class MainWindow
             If Not m_bo_InPrivate Then
                 m_browserState.ChangeUrl(pageIndex, nextTab.Url)
             End If
-            .ZoomLevel = nextTab.ZoomFactor / 100
+            .ZoomFactor = nextTab.ZoomFactor / 100
             Dim savedLoading As LastSavedLoading = New LastSavedLoading()
             savedLoading.SetScrollOffsets(webViewer.Page.WebView, nextTab.ScrollX, nextTab.ScrollY)
             ' The first slowly loaded tab becomes the current page when none is set.
@@ -662,7 +662,7 @@ Partial Public Class MainWindow
         m_slowlyLoadedTabs.Remove(nextTab)
     End Sub
 
-    Public Sub MagicCopy(source As String)
+    Public Sub MagicCopy(source As String) Implements IMyWindow.MagicCopy
         Dim magicSuccess As Boolean
 
         ' Does nothing unless the clipboard holds text, an image or a file list.
@@ -743,7 +743,7 @@ Partial Public Class MainWindow
         AddTab(s, Nothing, True)
     End Sub
 
-    Public Sub OpenImageInNewTab(imageURL As String)
+    Public Sub OpenImageInNewTab(imageURL As String) Implements IMyWindow.OpenImageInNewTab
         AddTab(imageURL, Nothing, True)
     End Sub
 
@@ -795,7 +795,7 @@ Partial Public Class MainWindow
     End Sub
 #End Region
 
-    Public Sub ResumeMagicCopyTimer()
+    Public Sub ResumeMagicCopyTimer() Implements IMyWindow.ResumeMagicCopyTimer
         m_magicCopyTimer.Enabled = True
     End Sub
 

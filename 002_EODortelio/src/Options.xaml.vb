@@ -74,7 +74,7 @@ Public Class Options
     Private oldBorderThicknessForGbWrap As Thickness
 
     Private Sub btnCleanSavedText_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
-        RemoveFieldsFromDatabase()
+        InputFields.RemoveFieldsFromDatabase()
         MessageBox.Show("Completed!", App.Name, MessageBoxButton.OK, MessageBoxImage.Information)
     End Sub
 

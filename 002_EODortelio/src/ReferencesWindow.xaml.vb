@@ -6,7 +6,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 
-Partial Public Class f
+Partial Public Class ReferencesWindow
     Inherits System.Windows.Window
     Implements IMyWindow
 

@@ -30,7 +30,7 @@ Class SaveVisitedSite
 
     Sub SaveVisitedSiteBody()
 
-        m_url = CleanAddress(m_url)
+        m_url = common.CleanAddress(m_url)
         ' A blank address or about:blank after cleaning is not recorded.
         If m_url.Length = 0 Or m_url = "about:blank" Then
             Exit Sub

@@ -532,7 +532,7 @@ Public Class WebPage : Inherits DependencyObject
         ' The button id is "btn" plus the first engine name. For example, "G" gives btnG. The name
         ' list must hold at least one entry. The script skips the styling when no button has that
         ' id.
-        Dim strSearchEngine As String = GlobalVariables.g_s_SearchEngineName.Item(0)
+        Dim strSearchEngine As String = GlobalVariables.g_s_SearchEngineName.Chars(0)
         Dim js As String = ""
         js += "var ctrl = document.getElementById(""btn" & strSearchEngine + """);" + vbCrLf
         js += "if (ctrl != null)" & vbCrLf

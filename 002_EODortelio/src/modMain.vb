@@ -322,10 +322,11 @@ L0:
 
         ' The font is built even when Options has no row, using whatever the globals already hold.
         ' The styles are OR-ed flags, so bold plus underline is Bold (1) Or Underline (4) = 5.
-        TooltipFont = New System.Drawing.Font(g_boToolTip_FontName, g_boToolTip_FontSize, IIf(g_boToolTip_FontBold, Drawing.FontStyle.Bold, 0) Or
+        TooltipFont = New System.Drawing.Font(g_boToolTip_FontName, g_boToolTip_FontSize, CType(IIf(g_boToolTip_FontBold, Drawing.FontStyle.Bold, 0) Or
                                                IIf(g_boToolTip_FontItalic, Drawing.FontStyle.Italic, 0) Or
                                                IIf(g_boToolTip_FontStrikethrough, Drawing.FontStyle.Strikeout, 0) Or
-                                               IIf(g_boToolTip_FontUnderline, Drawing.FontStyle.Underline, 0))
+                                               IIf(g_boToolTip_FontUnderline, Drawing.FontStyle.Underline, 0), Drawing.FontStyle))
+
 
         ' Blocked words are loaded only when parental control is on at load time.
         If g_bo_ParentalControlEnabled Then

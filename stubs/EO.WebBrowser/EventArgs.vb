@@ -25,15 +25,15 @@ Namespace EO.WebBrowser
             MenuInfo = New ContextMenuInfo With {.X = x, .Y = y}
         End Sub
 
-        Public ReadOnly Property Menu As New ContextMenu
+        Public ReadOnly Property Menu As New BrowserContextMenu
         Public ReadOnly Property MenuInfo As ContextMenuInfo
     End Class
 
-    Public Class ContextMenu
-        Public ReadOnly Property Items As New List(Of MenuItem)
+    Public Class BrowserContextMenu
+        Public ReadOnly Property Items As New List(Of BrowserMenuItem)
     End Class
 
-    Public Class MenuItem
+    Public Class BrowserMenuItem
         Public Property Text As String
         Public Property CommandId As Integer
     End Class
@@ -41,6 +41,10 @@ Namespace EO.WebBrowser
     Public Class ContextMenuInfo
         Public Property X As Integer
         Public Property Y As Integer
+        Public Property MediaType As ContextMenuMediaType
+        Public Property Suggestions As String() = New String() {}
+
+
     End Class
 
     Public Class ConsoleMessageEventArgs
@@ -65,6 +69,16 @@ Namespace EO.WebBrowser
         End Sub
 
         Public ReadOnly Property Url As String
+        Public ReadOnly Property Decision As Boolean?
+
+        Public Sub [Continue]()
+            _Decision = True
+        End Sub
+
+        Public Sub Cancel()
+            _Decision = False
+        End Sub
+
     End Class
 
     Public Class WndMsgEventArgs
@@ -100,11 +114,7 @@ Namespace EO.WebBrowser
 
         Public ReadOnly Property TargetUrl As String
         Public Property Accepted As Boolean
-    End Class
-End Namespace
+        Public Property WebView As WebView
 
-Namespace EO.WebBrowser.DOM
-    ''' <summary>The page's document object model; the stand-in has none of its own.</summary>
-    Friend Class NamespaceAnchor
     End Class
 End Namespace

@@ -30,6 +30,39 @@ Namespace EO.WebBrowser
         Public Event KeyDown As WndMsgEventHandler
         Public Event LoadFailed As LoadFailedEventHandler
         Public Event NewWindow As NewWindowHandler
+        Public Event Activate As EventHandler
+        Public Event Closed As WebViewClosedEventHandler
+        Public Event LaunchUrl As LaunchUrlEventHandler
+        Public Event LoadCompleted As LoadCompletedEventHandler
+        Public Event RequestPermissions As RequestPermissionEventHandler
+        Public Event BeforeRequestLoad As BeforeRequestLoadHandler
+        Public Event BeforeSendHeaders As RequestEventHandler
+        Public Event AfterReceiveHeaders As ResponseEventHandler
+        Public Event BeforeDownload As BeforeDownloadHandler
+        Public Event DownloadCompleted As DownloadEventHandler
+        Public Event DownloadCanceled As DownloadEventHandler
+        Public Event JSDialog As JSDialogEventHandler
+        Public Event JSExtInvoke As JSExtInvokeHandler
+        Public Event Command As CommandEventHandler
+        Public Event RenderUnresponsive As RenderUnresponsiveEventHandler
+        Public Event ScriptCallDone As ScriptCallDoneHandler
+        Public Event StatusMessageChanged As EventHandler
+        Public Event IsLoadingChanged As EventHandler
+        Public Event IsReadyChanged As EventHandler
+        Public Event CanGoBackChanged As EventHandler
+        Public Event CanGoForwardChanged As EventHandler
+        Public Event ZoomFactorChanged As EventHandler
+        Public Event GotFocus As EventHandler
+        Public Event MouseDown As MouseEventHandler
+        Public Event MouseClick As MouseEventHandler
+
+        Private m_handlers As New List(Of ResourceHandler)
+        Private m_zoom As Double = 1.0
+        Private m_loading As Boolean
+        Private m_ready As Boolean
+        Private m_scroll As System.Drawing.Point
+        Private m_document As DOM.Document
+
 
         ''' <summary>Places the view in the given host window and loads the address set before.</summary>
         Public Sub Create(ByVal hwnd As IntPtr)
@@ -38,6 +71,13 @@ Namespace EO.WebBrowser
                 m_view = New TextBox With {.Multiline = True, .ReadOnly = True, .Dock = DockStyle.Fill, .Text = GetText()}
                 AddHandler m_view.KeyDown, Sub(s, e) RaiseEvent KeyDown(Me, New WndMsgEventArgs(&H100, CInt(e.KeyCode)))
                 AddHandler m_view.MouseEnter, Sub(s, e) RaiseEvent MouseEnter(Me, e)
+                AddHandler m_view.MouseDown, Sub(s, e) RaiseEvent MouseDown(Me, e)
+                AddHandler m_view.MouseClick, Sub(s, e) RaiseEvent MouseClick(Me, e)
+                AddHandler m_view.GotFocus, Sub(s, e)
+                                                RaiseEvent GotFocus(Me, e)
+                                                RaiseEvent Activate(Me, e)
+                                            End Sub
+
                 AddHandler m_view.MouseUp, Sub(s, e)
                                                If e.Button = MouseButtons.Right Then RaiseEvent BeforeContextMenu(Me, New BeforeContextMenuEventArgs(e.X, e.Y))
                                            End Sub
@@ -112,21 +152,73 @@ Namespace EO.WebBrowser
             m_stopped = False
             RaiseEvent BeforeNavigate(Me, e)
             If e.Cancel OrElse m_stopped Then Return False
+            Dim request As New Request(url, ResourceType.MainFrame)
+            Dim r As New BeforeRequestLoadEventArgs(request)
+            RaiseEvent BeforeRequestLoad(Me, r)
+            If r.Canceled Then Return False
+            RaiseEvent BeforeSendHeaders(Me, New RequestEventArgs(request))
+            Dim backBefore As Boolean = CanGoBack, forwardBefore As Boolean = CanGoForward
             m_url = url
-            ShowPage("", url)
+            SetLoading(True)
             RaiseEvent UrlChanged(Me, EventArgs.Empty)
+            ShowPage(Fetch(request), url)
+            FinishLoad(backBefore, forwardBefore)
             Return True
         End Function
 
+        ''' <summary>
+        ''' The page of an address: what a registered resource handler that claims it writes, or a
+        ''' local HTML file; nothing is fetched from the network, so any other address is an empty page.
+        ''' </summary>
+        Private Function Fetch(ByVal request As Request) As String
+            For Each handler As ResourceHandler In m_handlers
+                If handler.Match(request) Then
+                    Dim response As New Response()
+                    handler.ProcessRequest(request, response)
+                    RaiseEvent AfterReceiveHeaders(Me, New ResponseEventArgs(response))
+                    Return response.GetText()
+                End If
+            Next
+            Dim address As Uri = Nothing
+            If Uri.TryCreate(request.Url, UriKind.Absolute, address) AndAlso address.IsFile AndAlso IO.File.Exists(address.LocalPath) Then
+                Return IO.File.ReadAllText(address.LocalPath)
+            End If
+            Return ""
+        End Function
+
+        Private Sub SetLoading(ByVal value As Boolean)
+            If m_loading = value Then Return
+            m_loading = value
+            RaiseEvent IsLoadingChanged(Me, EventArgs.Empty)
+        End Sub
+
+        Private Sub FinishLoad(ByVal backBefore As Boolean, ByVal forwardBefore As Boolean)
+            SetLoading(False)
+            If Not m_ready Then
+                m_ready = True
+                RaiseEvent IsReadyChanged(Me, EventArgs.Empty)
+            End If
+            RaiseEvent LoadCompleted(Me, New LoadCompletedEventArgs(m_url))
+            If backBefore <> CanGoBack Then RaiseEvent CanGoBackChanged(Me, EventArgs.Empty)
+            If forwardBefore <> CanGoForward Then RaiseEvent CanGoForwardChanged(Me, EventArgs.Empty)
+        End Sub
+
+
         ''' <summary>Loads the given HTML as the page; its title element becomes the title.</summary>
         Public Function LoadHtml(ByVal html As String) As NavigationTask
-            Dim m As Match = Regex.Match(If(html, ""), "<title[^>]*>(.*?)</title>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            ShowPage(If(html, ""), If(m.Success, System.Net.WebUtility.HtmlDecode(m.Groups(1).Value.Trim()), ""))
+            ShowPage(If(html, ""), "")
+
+            FinishLoad(CanGoBack, CanGoForward)
             Return New NavigationTask(m_url)
+
         End Function
 
         Private Sub ShowPage(ByVal html As String, ByVal title As String)
             m_html = html
+            m_document = Nothing
+            Dim m As Match = Regex.Match(html, "<title[^>]*>(.*?)</title>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            If m.Success Then title = System.Net.WebUtility.HtmlDecode(m.Groups(1).Value.Trim())
+
             If m_view IsNot Nothing Then m_view.Text = GetText()
             If title <> m_title Then
                 m_title = title
@@ -157,7 +249,159 @@ Namespace EO.WebBrowser
             End If
         End Sub
 
+        Public Sub Reload(Optional ByVal ignoreCache As Boolean = False)
+            If m_url <> "" Then Navigate(m_url)
+        End Sub
+
+        ''' <summary>The page's HTML as loaded.</summary>
+        Public ReadOnly Property Html As String
+            Get
+                Return m_html
+            End Get
+        End Property
+
+        Public ReadOnly Property IsReady As Boolean
+            Get
+                Return m_ready
+            End Get
+        End Property
+
+        Public ReadOnly Property IsLoading As Boolean
+            Get
+                Return m_loading
+            End Get
+        End Property
+
+        ''' <summary>The stand-in has no script engine: scripts can be queued but are not run.</summary>
+        Public ReadOnly Property CanEvalScript As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+
+        Public Property ZoomFactor As Double
+            Get
+                Return m_zoom
+            End Get
+            Set(value As Double)
+                If value = m_zoom Then Return
+                m_zoom = value
+                RaiseEvent ZoomFactorChanged(Me, EventArgs.Empty)
+            End Set
+        End Property
+
+        Public ReadOnly Property StatusMessage As String = ""
+        Public ReadOnly Property Favicon As System.Drawing.Image
+        Public Property CustomUserAgent As String
+        Public Property Engine As EO.WebEngine.Engine = EO.WebEngine.Engine.Default
+        Public Property Shortcuts As Shortcut()
+        Public Property IsNewWindow As Boolean
+
+        Public ReadOnly Property HasFocus As Boolean
+            Get
+                Return m_view IsNot Nothing AndAlso m_view.Focused
+            End Get
+        End Property
+
+        ''' <summary>The window of the view, once created.</summary>
+        Public ReadOnly Property Handle As IntPtr
+            Get
+                Return If(m_view IsNot Nothing, m_view.Handle, IntPtr.Zero)
+            End Get
+        End Property
+
+        ''' <summary>Without a script engine the script is not run and gives Nothing.</summary>
+        Public Function EvalScript(ByVal script As String, Optional ByVal wait As Boolean = False) As Object
+            Return Nothing
+        End Function
+
+        Public Function QueueScriptCall(ByVal script As String) As ScriptCall
+            Return QueueScriptCall(New ScriptCall(script))
+        End Function
+
+        ''' <summary>The call completes at once, with no result since no script is run.</summary>
+        Public Function QueueScriptCall(ByVal scriptCall As ScriptCall) As ScriptCall
+            scriptCall.Complete(Me)
+
+            RaiseEvent ScriptCallDone(Me, New ScriptCallDoneEventArgs(scriptCall))
+            Return scriptCall
+        End Function
+
+        Public Sub RegisterResourceHandler(ByVal handler As ResourceHandler)
+            m_handlers.Add(handler)
+        End Sub
+
+        Public Function GetScrollOffset() As System.Drawing.Point
+            Return m_scroll
+        End Function
+
+        Public Sub SetScrollOffset(ByVal x As Integer, ByVal y As Integer)
+            m_scroll = New System.Drawing.Point(x, y)
+        End Sub
+
+        Public Function GetPageSize() As System.Drawing.Size
+            Return If(m_view IsNot Nothing, m_view.Size, System.Drawing.Size.Empty)
+        End Function
+
+        ''' <summary>A picture of the view as it is shown.</summary>
+        Public Function Capture(Optional ByVal wholePage As Boolean = False) As System.Drawing.Image
+            Dim size As System.Drawing.Size = GetPageSize()
+            Dim image As New System.Drawing.Bitmap(Math.Max(size.Width, 1), Math.Max(size.Height, 1))
+            If m_view IsNot Nothing Then m_view.DrawToBitmap(image, New System.Drawing.Rectangle(System.Drawing.Point.Empty, size))
+            Return image
+        End Function
+
+        Public Function StartFindSession(ByVal text As String, ByVal matchCase As Boolean) As FindSession
+            Return New FindSession(Me, text, matchCase)
+        End Function
+
+        Friend Sub SelectText(ByVal start As Integer, ByVal length As Integer)
+            If m_view IsNot Nothing Then m_view.Select(start, length)
+        End Sub
+
+        ''' <summary>The stand-in's debug window: the page's address and HTML source.</summary>
+        Public Sub ShowDebugUI()
+            Dim source As New TextBox With {.Multiline = True, .ReadOnly = True, .ScrollBars = ScrollBars.Both, .Dock = DockStyle.Fill, .Text = m_html}
+            Dim window As New Form With {.Text = "Debug: " & m_url, .Width = 700, .Height = 500}
+            window.Controls.Add(source)
+            window.Show()
+        End Sub
+
+        ''' <summary>
+        ''' Downloads the address into the file: BeforeDownload first, then DownloadCompleted, or
+        ''' DownloadCanceled when the address cannot be read.
+        ''' </summary>
+        Public Sub Download(ByVal url As String, ByVal fileName As String)
+            Dim item As New DownloadItem(url, fileName)
+            RaiseEvent BeforeDownload(Me, New BeforeDownloadEventArgs(item))
+            Try
+                Using client As New System.Net.WebClient()
+                    client.DownloadFile(url, item.FullPath)
+                End Using
+                item.Finish()
+                RaiseEvent DownloadCompleted(Me, New DownloadEventArgs(item))
+            Catch ex As System.Net.WebException
+                item.Cancel()
+                RaiseEvent DownloadCanceled(Me, New DownloadEventArgs(item))
+            End Try
+        End Sub
+
+
+        ''' <summary>The page's window object, with a document of the page's elements.</summary>
+        Public Function GetDOMWindow() As DOM.Window
+            If Not m_ready Then Return Nothing
+            If m_document Is Nothing Then m_document = New DOM.Document(m_html)
+            Return New DOM.Window(m_document)
+        End Function
+
+        ''' <summary>Closes the view and raises Closed.</summary>
+        Public Sub Close(ByVal force As Boolean)
+            Dispose()
+            RaiseEvent Closed(Me, New WebViewClosedEventArgs())
+        End Sub
+
         Public Sub Dispose() Implements IDisposable.Dispose
+
             If m_view IsNot Nothing Then m_view.Dispose()
         End Sub
     End Class
@@ -173,5 +417,16 @@ Namespace EO.WebBrowser
 
     Public Class CommandIds
         Public Const Copy As Integer = 113
+
+        Private Shared ReadOnly m_userCommands As New List(Of String)
+
+        ''' <summary>Gives a command of the program's own an id above the engine's commands, the same id for the same name.</summary>
+        Public Shared Function RegisterUserCommand(ByVal name As String) As Integer
+            SyncLock m_userCommands
+                If Not m_userCommands.Contains(name) Then m_userCommands.Add(name)
+                Return 10000 + m_userCommands.IndexOf(name)
+            End SyncLock
+        End Function
     End Class
+
 End Namespace

@@ -214,32 +214,70 @@ Namespace EO.Wpf
         Public Property View2Width As GridLength
     End Class
 
-    ''' <summary>A view of a dock container: it holds dock items, one of them selected.</summary>
+    ''' <summary>A view of a dock container: it holds dock items and shows the selected one.</summary>
     Public Class DockView
-        Inherits System.Windows.Controls.TabControl
+        Inherits ContentControl
+
+        Private m_selectedIndex As Integer = -1
+
+        Public ReadOnly Property Items As New System.Collections.ObjectModel.ObservableCollection(Of DockItem)
+
+        Public Sub New()
+            AddHandler Items.CollectionChanged, AddressOf Items_CollectionChanged
+        End Sub
+
+        Public ReadOnly Property HasItems As Boolean
+            Get
+                Return Items.Count > 0
+            End Get
+        End Property
 
         Public Property SelectedItemIndex As Integer
             Get
-                Return SelectedIndex
+                Return m_selectedIndex
             End Get
             Set(value As Integer)
-                SelectedIndex = value
+                m_selectedIndex = If(value >= 0 AndAlso value < Items.Count, value, -1)
+                Content = SelectedItem
             End Set
         End Property
+
+        Public Property SelectedItem As DockItem
+            Get
+                Return If(m_selectedIndex >= 0, Items(m_selectedIndex), Nothing)
+            End Get
+            Set(value As DockItem)
+                SelectedItemIndex = Items.IndexOf(value)
+            End Set
+        End Property
+
+        Private Sub Items_CollectionChanged(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
+            For Each item As DockItem In Items
+                item.View = Me
+            Next
+            If m_selectedIndex >= Items.Count OrElse (m_selectedIndex < 0 AndAlso Items.Count > 0) Then
+                SelectedItemIndex = Items.Count - 1
+            Else
+                Content = SelectedItem
+            End If
+        End Sub
     End Class
 
     Public Class DockItem
-        Inherits System.Windows.Controls.TabItem
+        Inherits ContentControl
 
         Public Property ItemId As String
         Public Property Title As String
 
+        ''' <summary>The view that holds the item.</summary>
+        Public Property View As DockView
+
         ''' <summary>Takes the item out of the view that holds it.</summary>
         Public Sub Close()
-            Dim view = TryCast(Parent, ItemsControl)
-            If view IsNot Nothing Then view.Items.Remove(Me)
+            If View IsNot Nothing Then View.Items.Remove(Me)
         End Sub
     End Class
+
 
     Public Class DockItemNeededEventArgs
         Inherits EventArgs
@@ -277,9 +315,9 @@ Namespace EO.Wpf
                 item.ItemId = id
                 m_items(id) = item
             End If
-            Dim view = TryCast(item.Parent, Selector)
-            If view IsNot Nothing Then view.SelectedItem = item
+            If item.View IsNot Nothing Then item.View.SelectedItem = item
             Return item
+
         End Function
     End Class
 
