@@ -153,7 +153,12 @@ Partial Public Class MainWindow
         m_CurPage.WebView.ZoomFactor = 0.8F
         If IsNothing(m_hyperTouchWindow) Then
             m_hyperTouchWindow = New HypertouchArea(Me)
+            AddHandler m_hyperTouchWindow.QuoteReferencesEvent, AddressOf ExternalWindowQuoteHandler
+            AddHandler m_hyperTouchWindow.NewPage, AddressOf ExternalWindowNewPageHandler
+            AddHandler m_hyperTouchWindow.ShowReferences, AddressOf ExternalWindowReferenceHandler
+            AddHandler m_hyperTouchWindow.ActivateChanged, AddressOf HypertouchWindowActivateChanged
         End If
+
         m_hyperTouchWindow.AttachView2(m_mainSplitView)
         Dim availableWidth As Double = mainTabs.ActualWidth - 40 - m_mainSplitView.SplitterWidth
         ' Left view gets one third of the width after the 40 px margin and the splitter. For
@@ -595,8 +600,8 @@ Partial Public Class MainWindow
             ' Non-private windows share the default engine, and cache folders left by old engine
             ' versions are purged.
             EO.WebEngine.Engine.CleanUpCacheFolders(EO.WebEngine.CacheFolderCleanUpPolicy.AllOldVersions)
-            m_EOEngine = EO.WebEngine.Engine.Default
         End If
+
         m_ImportFile = pImportFile
         m_FileName = pFileName
     End Sub
@@ -606,6 +611,8 @@ Partial Public Class MainWindow
     ''' finishes. The startup window is hidden once only, on its own dispatcher.
     ''' </summary>
     Private Sub Window_Activated(ByVal sender As Object, ByVal e As EventArgs)
+        ActivateProc()
+
         ' if m_CurPage is not initialized, calling Activate1 can cause error thrown by breakpoint when Shopper is first opened
         If m_CurPage IsNot Nothing Then
             Dim thread As New Threading.Thread(AddressOf Activate1)

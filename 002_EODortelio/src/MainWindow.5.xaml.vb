@@ -180,7 +180,7 @@ Partial Public Class MainWindow : Inherits System.Windows.Window : Implements IM
                 win.Message = e.MessageText
                 win.Value = e.DefaultPromptText
                 Dim b As Boolean? = win.ShowDialog()
-                If b.HasValue AndAlso Not b Then
+                If b.HasValue AndAlso b.Value Then
                     e.OK(win.Value)
                 Else
                     e.Cancel()

@@ -40,7 +40,92 @@ Partial Public Class MainWindow
         App.Instance.m_bookmarksLogic.FillPanelWithControls(Me, m_bookMarksPanel, m_internalBookmarksPanel, m_panelUI)
     End Sub
 
+    ''' <summary>
+    ''' Makes the dock items asked for by id: the web views host, a new page's tab ("WebView:" and an
+    ''' address), and the console, objects and downloads panes below the pages.
+    ''' </summary>
+    Private Sub dockContainer_ItemNeeded(ByVal sender As Object, ByVal e As EO.Wpf.DockItemNeededEventArgs)
+        Select Case e.ItemId
+            Case WebViewItemIdPrefix
+                m_WebViewsHost = New EO.Wpf.DockView
+                e.Item = New EO.Wpf.DockItem With {.Content = m_WebViewsHost}
+            Case "Console"
+                m_ConsolePane = New ConsolePane
+                e.Item = New EO.Wpf.DockItem With {.Title = "Console", .Content = m_ConsolePane}
+                e.View = ToolViews()
+            Case "Objects"
+                m_ObjectsPane = New ObjectsPane
+                e.Item = New EO.Wpf.DockItem With {.Title = "Objects", .Content = m_ObjectsPane}
+                e.View = ToolViews()
+            Case "Downloads"
+                Dim pane As New DownloadsPane
+                pane.m_mainWindow = Me
+                pane.Bind(m_Downloads, m_downloadHistory)
+                e.Item = New EO.Wpf.DockItem With {.Title = "Downloads", .Content = pane}
+                e.View = ToolViews()
+            Case Else
+                If e.ItemId.StartsWith(WebViewItemIdPrefix) Then
+                    e.Item = AddTab("", Nothing, True)
+                    e.View = m_WebViewsHost
+                End If
+        End Select
+    End Sub
+
+    Private Function ToolViews() As EO.Wpf.DockView
+        If m_ToolViews Is Nothing Then m_ToolViews = New EO.Wpf.DockView
+        Return m_ToolViews
+    End Function
+
+    Private Sub btnGoBack_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        If m_CurPage IsNot Nothing Then m_CurPage.GoBack()
+    End Sub
+
+    Private Sub btnGoForward_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        If m_CurPage IsNot Nothing Then m_CurPage.GoForward()
+    End Sub
+
+    Private Sub btnReload_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        If m_CurPage IsNot Nothing Then m_CurPage.WebView.Reload()
+    End Sub
+
+    ''' <summary>Enter loads the typed address in the current page; Down moves into the address drop-down.</summary>
+    Private Sub txtUrl_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        If e.Key = Key.Enter AndAlso m_CurPage IsNot Nothing Then
+            ShowAddressList(False)
+            LoadWebSiteAtCurrentPage(m_txtUrl.Text.Trim())
+            e.Handled = True
+        ElseIf e.Key = Key.Down AndAlso m_addressBox.IsVisible Then
+            m_addressBox.Activate()
+            m_addressBox.AddressBox.Focus()
+        ElseIf e.Key = Key.Escape Then
+            ShowAddressList(False)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Typing in the address box lists the visited addresses that contain the text; an emptied box
+    ''' lists the visits by date.
+    ''' </summary>
+    Private Sub txtUrl_TextChanged(ByVal sender As Object, ByVal e As TextChangedEventArgs)
+        If m_addressBox Is Nothing OrElse Not m_txtUrl.IsKeyboardFocused Then Return
+        If m_txtUrl.Text = "" Then
+            db.FillAdress(m_addressBox.AddressBox)
+        Else
+            db.LoadListBox(m_txtUrl.Text, m_addressBox.AddressBox, m_addressBox.IsSortByAddress, m_addressBox.IsSortByVisitsCount, m_addressBox.IsSortByDate)
+        End If
+        ShowAddressList(m_addressBox.AddressBox.HasItems)
+    End Sub
+
+    ''' <summary>The main menu drops down from the main button.</summary>
+
+    Private Sub m_btnMain_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles m_btnMain.Click
+        m_btnMain.ContextMenu.PlacementTarget = m_btnMain
+        m_btnMain.ContextMenu.Placement = System.Windows.Controls.Primitives.PlacementMode.Bottom
+        m_btnMain.ContextMenu.IsOpen = True
+    End Sub
+
     Private Sub btnFavorite_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+
         FavoriteWindow.Instance(Me, Me).Show()
     End Sub
 

@@ -267,6 +267,9 @@ Class StartupOption
                     TaskBlank()
                 ElseIf m_callLastVisited Then
                     TaskLastSaved()
+                ElseIf m_callHomeGroup Then
+                    TaskLoadHomeGroup()
+
                 ElseIf m_callHelpPage Then
                     TaskLoadHelpPage()
                 ElseIf m_callParallelSearch Then

@@ -508,9 +508,13 @@ L0:
     End Function
 
 
+    ''' <summary>
+    ''' Whether intArg is an index of arr; an array that was never filled has none.
+    ''' </summary>
     Private Function IsInNumericalArray(arr() As String, intArg As Integer) As Boolean
-        Return True
+        Return arr IsNot Nothing AndAlso intArg >= 0 AndAlso intArg <= UBound(arr)
     End Function
+
 
     ''' <summary>
     ''' Digits are kept; every other character is shifted by num plus its 1-based position, downward

@@ -4,6 +4,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
 Imports System.Windows.Markup
+Imports System.Windows.Input
 Imports System.Windows.Media
 
 <Assembly: XmlnsDefinition("http://schemas.eowebsoft.com/2009/xaml/presentation", "EO.Wpf")>
@@ -77,6 +78,22 @@ Namespace EO.Wpf
 
         Public Property TabItemOverflowStrategy As TabItemOverflowStrategy
 
+        ''' <summary>Asks for a new tab (NewItemRequested); a template's "new tab" button uses it.</summary>
+        Public Shared ReadOnly NewItemCommand As New RoutedCommand("NewItem", GetType(TabControl))
+        ''' <summary>Asks to close the tab of the parameter's item (PreviewItemClose); a tab's close button uses it.</summary>
+        Public Shared ReadOnly CloseItemCommand As New RoutedCommand("CloseItem", GetType(TabControl))
+
+        Public Sub New()
+            CommandBindings.Add(New CommandBinding(NewItemCommand, Sub(s, e) RequestNewItem()))
+            CommandBindings.Add(New CommandBinding(CloseItemCommand, Sub(s, e) CloseItem(e.Parameter)))
+        End Sub
+
+
+        Protected Overrides Function GetContainerForItemOverride() As DependencyObject
+            Return New TabItem()
+        End Function
+
+
         ''' <summary>The header strip of the tabs, once the template is applied.</summary>
         Public ReadOnly Property HeaderElement As FrameworkElement
             Get
@@ -95,7 +112,10 @@ Namespace EO.Wpf
         Public Function CloseItem(ByVal item As Object) As Boolean
             Dim e As New ItemCloseEventArgs(PreviewItemCloseEvent, item)
             [RaiseEvent](e)
-            Return Not e.Cancel
+            If e.Cancel Then Return False
+            If ItemsSource Is Nothing Then Items.Remove(item)
+            Return True
+
         End Function
     End Class
 
@@ -168,9 +188,11 @@ Namespace EO.Wpf
         End Sub
     End Class
 
+    ''' <summary>A drop-down menu: it opens as a popup, like a context menu.</summary>
     Public Class Menu
-        Inherits System.Windows.Controls.Menu
+        Inherits System.Windows.Controls.ContextMenu
     End Class
+
 
     Public Class MenuItem
         Inherits System.Windows.Controls.MenuItem
@@ -195,6 +217,22 @@ Namespace EO.Wpf
         End Event
 
         Private m_position As Double
+        Private ReadOnly m_view1 As New ContentControl
+        Private ReadOnly m_view2 As New ContentControl
+        Private ReadOnly m_splitter As New GridSplitter With {.HorizontalAlignment = HorizontalAlignment.Stretch}
+
+        ''' <summary>Two views side by side with a splitter between them; the second shows only when set.</summary>
+        Public Sub New()
+            ColumnDefinitions.Add(New ColumnDefinition)
+            ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(0)})
+            ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(0)})
+            SetColumn(m_splitter, 1)
+            SetColumn(m_view2, 2)
+            Children.Add(m_view1)
+            Children.Add(m_splitter)
+            Children.Add(m_view2)
+            AddHandler m_splitter.DragCompleted, Sub(s, e) SplitterPosition = ColumnDefinitions(0).ActualWidth
+        End Sub
 
         ''' <summary>The width of the first view; setting it raises SplitterPositionChanged.</summary>
         Public Property SplitterPosition As Double
@@ -203,16 +241,54 @@ Namespace EO.Wpf
             End Get
             Set(value As Double)
                 m_position = value
+                If View2 IsNot Nothing Then ColumnDefinitions(0).Width = New GridLength(value)
                 [RaiseEvent](New RoutedEventArgs(SplitterPositionChangedEvent, Me))
             End Set
         End Property
 
-        Public Property SplitterWidth As Double
+        Public Property SplitterWidth As Double = 5
+
         Public Property View1 As Object
+            Get
+                Return m_view1.Content
+            End Get
+            Set(value As Object)
+                m_view1.Content = value
+            End Set
+        End Property
+
         Public Property View2 As Object
+            Get
+                Return m_view2.Content
+            End Get
+            Set(value As Object)
+                m_view2.Content = value
+                Dim shown As Boolean = value IsNot Nothing
+                ColumnDefinitions(1).Width = New GridLength(If(shown, SplitterWidth, 0))
+                ColumnDefinitions(2).Width = If(shown, New GridLength(1, GridUnitType.Star), New GridLength(0))
+                If Not shown Then ColumnDefinitions(0).Width = New GridLength(1, GridUnitType.Star)
+            End Set
+        End Property
+
         Public Property View1Width As GridLength
+            Get
+                Return ColumnDefinitions(0).Width
+            End Get
+            Set(value As GridLength)
+                ColumnDefinitions(0).Width = value
+            End Set
+        End Property
+
         Public Property View2Width As GridLength
+            Get
+                Return ColumnDefinitions(2).Width
+            End Get
+            Set(value As GridLength)
+                If View2 IsNot Nothing Then ColumnDefinitions(2).Width = value
+            End Set
+        End Property
     End Class
+
 
     ''' <summary>A view of a dock container: it holds dock items and shows the selected one.</summary>
     Public Class DockView
@@ -269,15 +345,17 @@ Namespace EO.Wpf
         Public Property ItemId As String
         Public Property Title As String
 
-        ''' <summary>The view that holds the item.</summary>
+        ''' <summary>The view that holds the item, if it stands in one.</summary>
         Public Property View As DockView
 
-        ''' <summary>Takes the item out of the view that holds it.</summary>
+        Friend Property Container As DockContainer
+
+        ''' <summary>Takes the item out of its view and out of its container.</summary>
         Public Sub Close()
             If View IsNot Nothing Then View.Items.Remove(Me)
+            If Container IsNot Nothing Then Container.Forget(Me)
         End Sub
     End Class
-
 
     Public Class DockItemNeededEventArgs
         Inherits EventArgs
@@ -289,15 +367,26 @@ Namespace EO.Wpf
         Public ReadOnly Property ItemId As String
         ''' <summary>The item that the handler makes for ItemId.</summary>
         Public Property Item As DockItem
+        ''' <summary>The view to show the item in, docked below the main area; Nothing shows it as the main area.</summary>
+        Public Property View As DockView
     End Class
 
-    ''' <summary>Holds dock items by id; an item asked for that it does not hold yet is made by the ItemNeeded handler.</summary>
+    ''' <summary>
+    ''' Holds dock items by id. An item asked for that it does not hold yet is made by the ItemNeeded
+    ''' handler; an item with no view fills the main area, the views of the others are docked below it.
+    ''' </summary>
     Public Class DockContainer
         Inherits ContentControl
 
         Private ReadOnly m_items As New Dictionary(Of String, DockItem)
+        Private ReadOnly m_layout As New DockPanel With {.LastChildFill = True}
+        Private m_main As DockItem
 
         Public Event ItemNeeded As EventHandler(Of DockItemNeededEventArgs)
+
+        Public Sub New()
+            Content = m_layout
+        End Sub
 
         Public Function GetItemById(ByVal id As String) As DockItem
             Dim item As DockItem = Nothing
@@ -313,12 +402,32 @@ Namespace EO.Wpf
                 item = e.Item
                 If item Is Nothing Then Return Nothing
                 item.ItemId = id
+                item.Container = Me
                 m_items(id) = item
+                If e.View Is Nothing Then
+                    If m_main IsNot Nothing Then m_layout.Children.Remove(m_main)
+                    m_main = item
+                    m_layout.Children.Add(item)
+                Else
+                    If e.View.Parent Is Nothing Then
+                        DockPanel.SetDock(e.View, System.Windows.Controls.Dock.Bottom)
+                        e.View.Height = 200
+                        m_layout.Children.Insert(0, e.View)
+                    End If
+                    If Not e.View.Items.Contains(item) Then e.View.Items.Add(item)
+                End If
             End If
             If item.View IsNot Nothing Then item.View.SelectedItem = item
             Return item
-
         End Function
+
+        Friend Sub Forget(ByVal item As DockItem)
+            If item.ItemId IsNot Nothing Then m_items.Remove(item.ItemId)
+            If item Is m_main Then
+                m_layout.Children.Remove(item)
+                m_main = Nothing
+            End If
+        End Sub
     End Class
 
     Public NotInheritable Class ThemeManager
@@ -344,8 +453,10 @@ Namespace EO.Wpf
             Next
             Dim control = TryCast(parent, Control)
             If control IsNot Nothing AndAlso control.Template IsNot Nothing Then
+                control.ApplyTemplate()
                 Return control.Template.FindName(name, control)
             End If
+
             Return Nothing
         End Function
     End Class
