@@ -6,28 +6,35 @@ Namespace Global.Sgml
     ''' Reads HTML, well-formed or not, into an XmlDocument through SgmlReader.
     ''' </summary>
     Public Class HtmlDoc
-        ''' <summary>The document with its whitespace text nodes, as the markup has them.</summary>
+        ''' <summary>
+        ''' Any HTML text, a fragment or a whole page with text around it (as the clipboard gives it),
+        ''' read as the body of a document: html holds head and then body.
+        ''' </summary>
         Public Shared Function GetDoc(ByVal html As String) As XmlDocument
-            Return Read(html, True)
+            Return Read("<html><head></head><body>" & html & "</body></html>")
         End Function
 
-        ''' <summary>The document without whitespace-only text, so that its elements can be walked by position.</summary>
+        ''' <summary>A whole page, read as it is written, without its document type declaration.</summary>
         Public Shared Function GetReadyDoc(ByVal html As String) As XmlDocument
-            Return Read(html, False)
+            Dim doc As XmlDocument = Read(html)
+            If doc.DocumentType IsNot Nothing Then doc.RemoveChild(doc.DocumentType)
+            Return doc
         End Function
 
-        Private Shared Function Read(ByVal html As String, ByVal keepWhitespace As Boolean) As XmlDocument
+        ''' <summary>Whitespace between elements is kept, as the callers walk the nodes by position.</summary>
+        Private Shared Function Read(ByVal html As String) As XmlDocument
             Using reader As New SgmlReader()
                 reader.DocType = "HTML"
                 reader.CaseFolding = CaseFolding.ToLower
-                reader.WhitespaceHandling = If(keepWhitespace, WhitespaceHandling.All, WhitespaceHandling.None)
+                reader.WhitespaceHandling = WhitespaceHandling.All
                 reader.InputStream = New StringReader(If(html, ""))
                 Dim doc As New XmlDocument()
-                doc.PreserveWhitespace = keepWhitespace
+                doc.PreserveWhitespace = True
                 doc.XmlResolver = Nothing
                 doc.Load(reader)
                 Return doc
             End Using
         End Function
+
     End Class
 End Namespace
