@@ -69,7 +69,15 @@ Namespace EO.WebBrowser
             Dim host As Control = Control.FromHandle(hwnd)
             If host IsNot Nothing Then
                 m_view = New TextBox With {.Multiline = True, .ReadOnly = True, .Dock = DockStyle.Fill, .Text = GetText()}
-                AddHandler m_view.KeyDown, Sub(s, e) RaiseEvent KeyDown(Me, New WndMsgEventArgs(&H100, CInt(e.KeyCode)))
+                AddHandler m_view.KeyDown, Sub(s, e)
+                                               RaiseEvent KeyDown(Me, New WndMsgEventArgs(&H100, CInt(e.KeyCode)))
+                                               For Each shortcut As Shortcut In If(Shortcuts, New Shortcut() {})
+                                                   If CInt(shortcut.Key) = CInt(e.KeyCode) AndAlso shortcut.Control = e.Control AndAlso shortcut.Alt = e.Alt AndAlso shortcut.Shift = e.Shift Then
+                                                       RaiseEvent Command(Me, New CommandEventArgs(shortcut.CommandId))
+                                                   End If
+                                               Next
+                                           End Sub
+
                 AddHandler m_view.MouseEnter, Sub(s, e) RaiseEvent MouseEnter(Me, e)
                 AddHandler m_view.MouseDown, Sub(s, e) RaiseEvent MouseDown(Me, e)
                 AddHandler m_view.MouseClick, Sub(s, e) RaiseEvent MouseClick(Me, e)
@@ -242,12 +250,19 @@ Namespace EO.WebBrowser
             If m_view IsNot Nothing Then m_view.Focus()
         End Sub
 
-        ''' <summary>Runs an editing command on the view; CommandIds.Copy copies the selected text.</summary>
+        ''' <summary>
+        ''' Runs a command on the view: CommandIds.Copy copies the selected text, and a command of the
+        ''' program's own (RegisterUserCommand) is handed back through the Command event. The engine's
+        ''' other commands (print, source, spelling) are not part of the stand-in.
+        ''' </summary>
         Public Sub ExecCommand(ByVal command As Integer)
             If command = CommandIds.Copy AndAlso m_view IsNot Nothing AndAlso m_view.SelectionLength > 0 Then
                 Clipboard.SetText(m_view.SelectedText)
+            ElseIf CommandIds.IsUserCommand(command) Then
+                RaiseEvent Command(Me, New CommandEventArgs(command))
             End If
         End Sub
+
 
         Public Sub Reload(Optional ByVal ignoreCache As Boolean = False)
             If m_url <> "" Then Navigate(m_url)
@@ -394,11 +409,24 @@ Namespace EO.WebBrowser
             Return New DOM.Window(m_document)
         End Function
 
-        ''' <summary>Closes the view and raises Closed.</summary>
+        Private m_closed As Boolean
+
+        ''' <summary>
+        ''' Closes the view once. Closed follows when the caller's thread is next free, as from the
+        ''' engine, or at once where the thread has no message loop.
+        ''' </summary>
         Public Sub Close(ByVal force As Boolean)
+            If m_closed Then Return
+            m_closed = True
             Dispose()
-            RaiseEvent Closed(Me, New WebViewClosedEventArgs())
+            Dim context As System.Threading.SynchronizationContext = System.Threading.SynchronizationContext.Current
+            If context IsNot Nothing Then
+                context.Post(Sub(state) RaiseEvent Closed(Me, New WebViewClosedEventArgs()), Nothing)
+            Else
+                RaiseEvent Closed(Me, New WebViewClosedEventArgs())
+            End If
         End Sub
+
 
         Public Sub Dispose() Implements IDisposable.Dispose
 
@@ -427,6 +455,11 @@ Namespace EO.WebBrowser
                 Return 10000 + m_userCommands.IndexOf(name)
             End SyncLock
         End Function
+
+        Friend Shared Function IsUserCommand(ByVal command As Integer) As Boolean
+            Return command >= 10000 AndAlso command < 10000 + m_userCommands.Count
+        End Function
+
     End Class
 
 End Namespace
