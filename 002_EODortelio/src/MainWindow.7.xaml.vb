@@ -205,7 +205,12 @@ Partial Public Class MainWindow
         If e.OriginalSource IsNot mainTabs Then Return
         Dim page As WebPage = TryCast(mainTabs.SelectedItem, WebPage)
         If page Is Nothing OrElse page Is m_CurPage Then Return
-        If m_CurPage IsNot Nothing Then DetachPage(m_CurPage)
+        If m_CurPage IsNot Nothing Then
+            ' The session keeps where the page left was scrolled to.
+            If Not m_bo_InPrivate AndAlso m_Pages.Contains(m_CurPage) Then m_browserState.ChangeScrollBarsPositions(m_Pages.IndexOf(m_CurPage), m_CurPage.WebView)
+            DetachPage(m_CurPage)
+        End If
+
         m_CurPage = page
         If m_WebViewsHost IsNot Nothing Then m_WebViewsHost.SelectedItemIndex = m_Pages.IndexOf(page)
         AttachPage(page)

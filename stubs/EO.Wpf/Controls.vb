@@ -514,10 +514,22 @@ Namespace EO.Wpf.Localization
 End Namespace
 
 Namespace EO.WebBrowser.Wpf
-    ''' <summary>A WPF element that holds a WebView.</summary>
+    ''' <summary>A WPF element that holds a WebView; once loaded, the view is created in a Windows Forms host inside it.</summary>
     Public Class WebControl
         Inherits ContentControl
 
         Public Property WebView As EO.WebBrowser.WebView = New EO.WebBrowser.WebView
+
+        Public Sub New()
+            AddHandler Loaded, AddressOf WebControl_Loaded
+        End Sub
+
+        Private Sub WebControl_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
+            If WebView.IsCreated Then Return
+            Dim panel As New System.Windows.Forms.Panel
+            Content = New System.Windows.Forms.Integration.WindowsFormsHost With {.Child = panel}
+            WebView.Create(panel.Handle)
+        End Sub
     End Class
+
 End Namespace
