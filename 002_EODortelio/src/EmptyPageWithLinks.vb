@@ -38,7 +38,7 @@ Public Class EmptyPageWithLinks
         ' carries the image itself.
         Dim img As Image = ImageTools.GetResourceImageAsDrawingImage("8 Presets.ico")
         Dim imgBase64 As String = ImageTools.ImageToBase64String(img)
-        nodeTD.Attributes.Item("src").Value = imgUrl & imgBase64
+        nodeTD.Attributes.ItemOf("src").Value = imgUrl & imgBase64
     End Sub
 
     Public Sub BuildEmptyPage()
@@ -281,14 +281,14 @@ Public Class EmptyPageWithLinks
         node = node.FirstChild.NextSibling 'td class gallery
 
         Dim nodeA As XmlNode = node.FirstChild.NextSibling 'a
-        nodeA.Attributes.Item("href").Value = "http://" & shortcut.m_url
+        nodeA.Attributes.ItemOf("href").Value = "http://" & shortcut.m_url
 
         Dim nodeImg As XmlNode = nodeA.FirstChild.NextSibling 'img
         Dim imgUrl As String = shortcut.m_imageUrl
         If imgUrl = "" Then
             ReplaceImageForHTTPSSite(doc, nodeImg, shortcut.m_largeIcon)
         Else
-            nodeImg.Attributes.Item("src").Value = imgUrl
+            nodeImg.Attributes.ItemOf("src").Value = imgUrl
         End If
 
         Dim nodeTR As XmlNode = nodeImg.NextSibling
@@ -298,7 +298,7 @@ Public Class EmptyPageWithLinks
             nodeTR = nodeTR.NextSibling 'tr
             Dim nodeIcon As XmlNode = nodeTR.FirstChild.NextSibling
 
-            nodeIcon.Attributes.Item("src").Value = shortcut.m_icon
+            nodeIcon.Attributes.ItemOf("src").Value = shortcut.m_icon
 
             Dim description As String = shortcut.m_description
             ReplaceHTMLSymbols(description)
@@ -451,12 +451,12 @@ Public Class EmptyPageWithLinks
         Dim divIcon As XmlNode = doc.CreateNode(XmlNodeType.Element, "img", Nothing)
 
         ' A freshly created element has no attributes, so src is always added here.
-        If divIcon.Attributes.Item("src") Is Nothing Then
+        If divIcon.Attributes.ItemOf("src") Is Nothing Then
             Dim attr = doc.CreateAttribute("src")
             divIcon.Attributes.Append(attr)
         End If
 
-        divIcon.Attributes.Item("src").Value = largeIcon
+        divIcon.Attributes.ItemOf("src").Value = largeIcon
 
         Dim sHTML = String.Format("By security reasons screenshots from secured {0} locations are not displayed", "<span style=""color:red"">" & "https://" & "</span>")
         divText.InnerXml = sHTML
