@@ -131,12 +131,13 @@ Namespace EO.WebBrowser
         End Property
 
         Public Function LoadUrl(ByVal url As String) As NavigationTask
-            If Navigate(url) Then
-                If m_index < m_history.Count - 1 Then m_history.RemoveRange(m_index + 1, m_history.Count - m_index - 1)
-                m_history.Add(url)
-                m_index = m_history.Count - 1
-            End If
+            Navigate(url, Sub()
+                              If m_index < m_history.Count - 1 Then m_history.RemoveRange(m_index + 1, m_history.Count - m_index - 1)
+                              m_history.Add(url)
+                              m_index = m_history.Count - 1
+                          End Sub)
             Return New NavigationTask(url)
+
         End Function
 
         Public Function GoBack() As NavigationTask
@@ -150,12 +151,17 @@ Namespace EO.WebBrowser
         Private Function Walk(ByVal stepBy As Integer) As NavigationTask
             Dim target As Integer = m_index + stepBy
             If target < 0 OrElse target >= m_history.Count Then Return New NavigationTask(m_url)
-            If Navigate(m_history(target)) Then m_index = target
+            Navigate(m_history(target), Sub() m_index = target)
+
             Return New NavigationTask(m_url)
         End Function
 
-        ''' <summary>Raises BeforeNavigate and, unless it is stopped, makes the address the current page.</summary>
-        Private Function Navigate(ByVal url As String) As Boolean
+        ''' <summary>
+        ''' Raises BeforeNavigate and, unless it is stopped, makes the address the current page;
+        ''' moveHistory moves the history to it before the page's events, so they see the new state.
+        ''' </summary>
+        Private Function Navigate(ByVal url As String, Optional ByVal moveHistory As Action = Nothing) As Boolean
+
             Dim e As New BeforeNavigateEventArgs(url)
             m_stopped = False
             RaiseEvent BeforeNavigate(Me, e)
@@ -167,7 +173,9 @@ Namespace EO.WebBrowser
             RaiseEvent BeforeSendHeaders(Me, New RequestEventArgs(request))
             Dim backBefore As Boolean = CanGoBack, forwardBefore As Boolean = CanGoForward
             m_url = url
+            If moveHistory IsNot Nothing Then moveHistory()
             SetLoading(True)
+
             RaiseEvent UrlChanged(Me, EventArgs.Empty)
             ShowPage(Fetch(request), url)
             FinishLoad(backBefore, forwardBefore)
