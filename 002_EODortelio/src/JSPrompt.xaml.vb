@@ -43,5 +43,4 @@ Partial Public Class JSPrompt
         Me.DialogResult = False
     End Sub
 
-
 End Class

@@ -158,7 +158,6 @@ Partial Public Class MainWindow
             AddHandler m_hyperTouchWindow.ShowReferences, AddressOf ExternalWindowReferenceHandler
             AddHandler m_hyperTouchWindow.ActivateChanged, AddressOf HypertouchWindowActivateChanged
         End If
-
         m_hyperTouchWindow.AttachView2(m_mainSplitView)
         Dim availableWidth As Double = mainTabs.ActualWidth - 40 - m_mainSplitView.SplitterWidth
         ' Left view gets one third of the width after the 40 px margin and the splitter. For
@@ -601,7 +600,6 @@ Partial Public Class MainWindow
             ' versions are purged.
             EO.WebEngine.Engine.CleanUpCacheFolders(EO.WebEngine.CacheFolderCleanUpPolicy.AllOldVersions)
         End If
-
         m_ImportFile = pImportFile
         m_FileName = pFileName
     End Sub
@@ -612,7 +610,6 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub Window_Activated(ByVal sender As Object, ByVal e As EventArgs)
         ActivateProc()
-
         ' if m_CurPage is not initialized, calling Activate1 can cause error thrown by breakpoint when Shopper is first opened
         If m_CurPage IsNot Nothing Then
             Dim thread As New Threading.Thread(AddressOf Activate1)

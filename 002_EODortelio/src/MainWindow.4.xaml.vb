@@ -82,7 +82,7 @@ Partial Public Class MainWindow : Inherits Window : Implements IMyWindow
     End Sub
     Private Sub mnuLoadImages_Click(sender As Object, e As RoutedEventArgs)
         Dim eomnuSupressImages As EO.Wpf.MenuItem
-        eomnuSupressImages = TryCast(EO.Wpf.UIElementHelper.GetVisualChild(mainTabs, "eomnuSupressImages"), EO.Wpf.MenuItem)
+        eomnuSupressImages = TryCast(EO.Wpf.UIElementHelper.GetVisualChild(mainTabs, "mnuLoadImages"), EO.Wpf.MenuItem)
 
         m_useImages = eomnuSupressImages.IsChecked
 
@@ -151,7 +151,6 @@ Partial Public Class MainWindow : Inherits Window : Implements IMyWindow
             m_s_SearchString2 = m_parallelSearch.m_s_SearchString2
             RemoveHandler m_parallelSearch.QuoteReferencesEvent, AddressOf ExternalWindowQuoteHandler
             RemoveHandler m_parallelSearch.Closed, AddressOf ParallelSearchWindowClosed
-
             RemoveHandler m_parallelSearch.NewPage, AddressOf ExternalWindowNewPageHandler
             RemoveHandler m_parallelSearch.ShowReferences, AddressOf ExternalWindowReferenceHandler
             m_parallelSearch.Close()

@@ -269,7 +269,6 @@ Class StartupOption
                     TaskLastSaved()
                 ElseIf m_callHomeGroup Then
                     TaskLoadHomeGroup()
-
                 ElseIf m_callHelpPage Then
                     TaskLoadHelpPage()
                 ElseIf m_callParallelSearch Then

@@ -327,7 +327,6 @@ L0:
                                                IIf(g_boToolTip_FontStrikethrough, Drawing.FontStyle.Strikeout, 0) Or
                                                IIf(g_boToolTip_FontUnderline, Drawing.FontStyle.Underline, 0), Drawing.FontStyle))
 
-
         ' Blocked words are loaded only when parental control is on at load time.
         If g_bo_ParentalControlEnabled Then
             LoadListOfBlockedWords()
@@ -514,7 +513,6 @@ L0:
     Private Function IsInNumericalArray(arr() As String, intArg As Integer) As Boolean
         Return arr IsNot Nothing AndAlso intArg >= 0 AndAlso intArg <= UBound(arr)
     End Function
-
 
     ''' <summary>
     ''' Digits are kept; every other character is shifted by num plus its 1-based position, downward

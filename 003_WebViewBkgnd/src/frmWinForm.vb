@@ -142,7 +142,6 @@ Partial Public Class frmWinForm
         AddHandler m_WebView.FaviconChanged, AddressOf m_WebView_FaviconChanged
         AddHandler m_WebView.ConsoleMessage, AddressOf m_WebView_ConsoleMessage
         AddHandler m_WebView.TitleChanged, AddressOf m_WebView_TitleChanged
-
         'Certificate errors
         AddHandler m_WebView.CertificateError, AddressOf m_WebView_CertificateErrorHandler
 
@@ -202,7 +201,6 @@ Partial Public Class frmWinForm
         row.Date__ = Now
         adapt.Update(tb)
     End Sub
-
 #End Region
 
 #Region "Events (extended)"

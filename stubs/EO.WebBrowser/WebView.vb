@@ -1,9 +1,10 @@
 ' Stand-in for EO.WebBrowser.WebView, a browser engine that is not rebuilt here.
 ' It keeps the state a browser keeps: the address, a back/forward history, the loaded HTML and its
 ' title. Navigating raises BeforeNavigate, and the navigation goes on unless a handler cancels it or
-' calls StopLoad. Nothing is fetched from the network: an address loads as an empty page. The view is
-' a read-only text box placed in the host window given to Create; it shows the page's text, and its
-' keys, mouse and right click raise KeyDown, MouseEnter and BeforeContextMenu.
+' calls StopLoad. A navigation fetches nothing from the network: an address loads as an empty page;
+' Download alone fetches its address into a file. The view is a read-only text box placed in the host
+' window given to Create; it shows the page's text and no menu of its own, and its keys, mouse and
+' right click raise KeyDown, MouseEnter and BeforeContextMenu.
 Imports System.Text.RegularExpressions
 Imports System.Windows.Forms
 
@@ -68,7 +69,7 @@ Namespace EO.WebBrowser
         Public Sub Create(ByVal hwnd As IntPtr)
             Dim host As Control = Control.FromHandle(hwnd)
             If host IsNot Nothing Then
-                m_view = New TextBox With {.Multiline = True, .ReadOnly = True, .Dock = DockStyle.Fill, .Text = GetText()}
+                m_view = New TextBox With {.Multiline = True, .ReadOnly = True, .Dock = DockStyle.Fill, .Text = GetText(), .ContextMenu = New ContextMenu()}
                 AddHandler m_view.KeyDown, Sub(s, e)
                                                RaiseEvent KeyDown(Me, New WndMsgEventArgs(&H100, CInt(e.KeyCode)))
                                                For Each shortcut As Shortcut In If(Shortcuts, New Shortcut() {})

@@ -1,6 +1,6 @@
 ' Stand-in for the SautinSoft HTML-to-RTF converter: it writes the text of the HTML, a paragraph a
-' line, as RTF, or as the plainest .docx where Docx is asked for. Serial is kept; the stand-in has
-' no licensed mode.
+' line, as RTF, or as the plainest .docx where Docx is asked for (ConvertString, which returns text: Word's XML
+' form). Serial is kept; the stand-in has no licensed mode.
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Net
@@ -39,8 +39,12 @@ Namespace SautinSoft
             Return 0
         End Function
 
-        ''' <summary>The RTF text of the HTML.</summary>
+        ''' <summary>The HTML as RTF text, or where Docx is asked for as a Word document in Word's XML form, which is text.</summary>
         Public Function ConvertString(ByVal html As String) As String
+            If OutputFormat = eOutputFormat.Docx Then
+                Return "<?xml version=""1.0"" encoding=""UTF-8"" standalone=""yes""?><?mso-application progid=""Word.Document""?><w:wordDocument xmlns:w=""http://schemas.microsoft.com/office/word/2003/wordml""><w:body>" &
+                    String.Concat(Paragraphs(html).Select(Function(p) "<w:p><w:r><w:t>" & SecurityElement(p) & "</w:t></w:r></w:p>")) & "</w:body></w:wordDocument>"
+            End If
             Dim rtf As New StringBuilder("{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}\f0\fs22" & vbCrLf)
             For Each paragraph As String In Paragraphs(html)
                 For Each c As Char In paragraph
