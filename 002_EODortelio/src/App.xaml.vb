@@ -83,10 +83,10 @@ Public Class App
         wnd.Show()
     End Sub
 
-    Private Sub VisibleMode(mImportFileName As String)
+    Private Sub VisibleMode(mImportFileName As String, mFileName As String)
         Dim thrdVisibleMode As New System.Threading.Thread(AddressOf VisibleModeThread)
         thrdVisibleMode.Start()
-        NewMainWindow(mImportFileName)
+        NewMainWindow(mImportFileName, mFileName:=mFileName)
     End Sub
 
     Private Sub VisibleModeThread()
@@ -541,7 +541,7 @@ Public Class App
         If m_invisibleMode Then
             InvisibleMode()
         Else
-            VisibleMode(mImportFileName)
+            VisibleMode(mImportFileName, strFileName)
         End If
 
     End Sub
@@ -569,7 +569,7 @@ Public Class App
         End If
         mainWnd = Nothing
 
-        If mImportFileName.Length > 0 Or mFileName.Length > 0 Or bReopen Then
+        If mImportFileName.Length > 0 Or mFileName.Length > 0 Or bReopen Or incognito Then
             mainWnd = New MainWindow(incognito, mImportFileName, mFileName)
             mainWnd.LoadDefault()
         Else

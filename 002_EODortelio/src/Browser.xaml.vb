@@ -212,6 +212,8 @@ Partial Public Class MainWindow
 
             mainTabs.ApplyTemplate()
             m_firstActivate = False
+            ' Show raises this first: the window's parts exist before a page is attached.
+            InitWindow3()
 
         End If
 
@@ -430,9 +432,10 @@ Partial Public Class MainWindow
 
     Private Sub CloseAllPages()
 
-        ' Each page is detached before the collections are cleared. The host is cleared only if it
-        ' exists.
-        For Each openPage As WebPage In m_Pages
+        ' Each page is detached before the collections are cleared, the last first: the browser state
+        ' still counts the pages before it, so each closes at its own index. The host is cleared only
+        ' if it exists.
+        For Each openPage As WebPage In m_Pages.Reverse()
             DetachPageOnClose(openPage)
         Next
         m_Pages.Clear()

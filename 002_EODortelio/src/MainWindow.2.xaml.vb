@@ -251,6 +251,13 @@ Partial Public Class MainWindow
         ' Acts as a toggle: a call while the window is open closes it instead. A failed Close is
         ' ignored and the flag is cleared anyway.
         If Not m_bParallelSearchOpen Then
+            ' Without its two sources the search asks for them first, in the program's chooser.
+            If m_s_SearchString1 = "" OrElse m_s_SearchString2 = "" Then
+                Dim chooser As New SelectSearchEngine With {.Owner = Me}
+                If Not chooser.ShowDialog().GetValueOrDefault() Then Return
+                m_s_SearchString1 = chooser.m_s_SearchString1
+                m_s_SearchString2 = chooser.m_s_SearchString2
+            End If
             m_bParallelSearchOpen = True
             m_parallelSearch = New ParallelSearchWindow()
             m_parallelSearch.m_phrase = phrase

@@ -88,17 +88,19 @@ Partial Public Class MainWindow
         If m_CurPage IsNot Nothing Then m_CurPage.WebView.Reload()
     End Sub
 
-    ''' <summary>Enter loads the typed address in the current page; Down moves into the address drop-down.</summary>
+    ''' <summary>
+    ''' Enter loads the typed address in the current page, or searches text that is not an address with
+    ''' the address field's search engine; Down moves into the address drop-down.
+    ''' </summary>
     Private Sub txtUrl_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
         If e.Key = Key.Enter AndAlso m_CurPage IsNot Nothing Then
             ShowAddressList(False)
-            LoadWebSiteAtCurrentPage(m_txtUrl.Text.Trim())
+            Dim typed As String = m_txtUrl.Text.Trim()
+            LoadWebSiteAtCurrentPage(If(db.IsDomainCorrect(typed), typed, GlobalVariables.g_s_SearchEngineQueryString & typed))
             e.Handled = True
         ElseIf e.Key = Key.Down AndAlso m_addressBox.IsVisible Then
             m_addressBox.Activate()
             m_addressBox.AddressBox.Focus()
-        ElseIf e.Key = Key.Escape Then
-            ShowAddressList(False)
         End If
     End Sub
 
@@ -146,9 +148,12 @@ Partial Public Class MainWindow
         m_ContentWasRendered = True
     End Sub
 
-    ''' <summary>Saves the session, ends the auto-save thread and closes the pages.</summary>
+    ''' <summary>
+    ''' Saves the session, ends the auto-save thread and closes the pages. A window without pages (the
+    ''' hidden main window when the start-up chooser closes without a choice) leaves the saved session.
+    ''' </summary>
     Private Sub Window_Closing(ByVal sender As Object, ByVal e As CancelEventArgs)
-        SaveSettingsRightNow()
+        If m_Pages.Count > 0 Then SaveSettingsRightNow()
         m_closing = True
         m_eventCloseWindow.Set()
         RemoveWindowHook()
@@ -179,11 +184,30 @@ Partial Public Class MainWindow
         e.Handled = True
     End Sub
 
-    ''' <summary>The wheel over the tab strip selects the previous or the next tab.</summary>
-    Private Sub Window_MouseWheel(ByVal sender As Object, ByVal e As MouseWheelEventArgs)
+    ''' <summary>
+    ''' The wheel over the tab strip selects the previous or the next tab, before the tab control or
+    ''' the hosted view takes it.
+    ''' </summary>
+    Private Sub mainTabs_PreviewMouseWheel(ByVal sender As Object, ByVal e As MouseWheelEventArgs)
         If mainTabs.HeaderElement Is Nothing OrElse Not mainTabs.HeaderElement.IsMouseOver OrElse m_Pages.Count = 0 Then Return
         mainTabs.SelectedIndex = (mainTabs.SelectedIndex + If(e.Delta > 0, m_Pages.Count - 1, 1)) Mod m_Pages.Count
         e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Ctrl and the wheel zoom (Window_PreviewMouseWheel) and the tab strip takes its own wheel
+    ''' (mainTabs_PreviewMouseWheel); the rest of the window has nothing that the wheel moves.
+    ''' </summary>
+    Private Sub Window_MouseWheel(ByVal sender As Object, ByVal e As MouseWheelEventArgs)
+    End Sub
+
+    ''' <summary>
+    ''' A click on the window closes the form-field list, and outside the tab control (which has its
+    ''' own handler) the address drop-down.
+    ''' </summary>
+    Private Sub Window_MouseDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+        If m_addressBox IsNot Nothing AndAlso Not mainTabs.IsMouseOver Then ShowAddressList(False)
+        PopUpInputFields.IsOpen = False
     End Sub
 
     ''' <summary>A bookmark dragged along the bookmarks bar shows the drag cursor.</summary>

@@ -28,6 +28,19 @@ Partial Public Class MainWindow
 #End Region
 
 #Region "Windows Shortcuts"
+    ''' <summary>
+    ''' The program's shortcuts while the focus is outside the page view: Ctrl+F opens the find window as
+    ''' the page's find command does; Escape closes the address drop-down and the form-field list.
+    ''' </summary>
+    Private Sub mainTabs_PreviewKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+        If e.Key = Key.F AndAlso Keyboard.Modifiers = ModifierKeys.Control AndAlso m_CurPage IsNot Nothing Then
+            WebView_Command(m_CurPage.WebView, New EO.WebBrowser.CommandEventArgs(m_nFindCommand))
+            e.Handled = True
+        ElseIf e.Key = Key.Escape Then
+            If m_addressBox IsNot Nothing Then ShowAddressList(False)
+            PopUpInputFields.IsOpen = False
+        End If
+    End Sub
 #End Region
 
 #Region "Images"
@@ -39,6 +52,9 @@ Partial Public Class MainWindow
     ''' and it becomes the main window only when no startup window exists.
     ''' </summary>
     Private Sub InitWindow3()
+        ' ActivateProc, Window_Loaded and LoadHomeGroup each ask for it: it runs once per window.
+        If Not m_firstPass Then Return
+        m_firstPass = False
         ' The stored download history is replaced by an empty one when none is saved or when
         ' m_EOEngine is set.
         If My.Settings.DownloadHistory Is Nothing Or m_EOEngine IsNot Nothing Then

@@ -38,8 +38,6 @@ Public Class ParallelSearchWindow
     End Sub
 
     Private Sub Window_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        If m_s_SearchString1 = "" Then m_s_SearchString1 = g_s_ParallelSearch_String1
-        If m_s_SearchString2 = "" Then m_s_SearchString2 = g_s_ParallelSearch_String2
         m_txtSearch.Text = m_phrase
         Search(m_phrase)
     End Sub

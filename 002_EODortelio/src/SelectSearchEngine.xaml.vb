@@ -2,6 +2,8 @@ Imports System.Data.OleDb
 Imports System.Data.SqlClient
 
 Public Class SelectSearchEngine
+  Public g_s_ParallelSearch_Name1 As String = ""
+  Public g_s_ParallelSearch_Name2 As String = ""
 
   Public m_s_SearchString1 As String = ""
   Public m_s_SearchString2 As String = ""
@@ -11,6 +13,8 @@ Public Class SelectSearchEngine
   Private m_l_SearchEngineID1 As Integer
   Private m_l_SearchEngineID2 As Integer
 
+  Public g_s_ParallelSearch_String1 As String
+  Private g_s_ParallelSearch_String2 As String
 
   Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
     ShowSearchEngines()

@@ -156,7 +156,7 @@ Public Class WebPage : Inherits DependencyObject
 
     'process certificate error event
     Private Sub m_WebView_CertificateErrorHandler(ByVal sender As Object, ByVal e As EO.WebBrowser.CertificateErrorEventArgs)
-        Call WebViewTool.CertificateErrorHandler(m_mainWindow, sender, e)
+        If WebViewTool.CertificateErrorHandler(m_mainWindow, sender, e) Then m_badSSLCertificatePageURL = e.Url
     End Sub
 
     'hangle a status changed event

@@ -16,23 +16,25 @@ Public Class WebViewTool
 
     ''' <summary>
     ''' A site whose certificate the user accepted before loads at once; otherwise the user is asked.
-    ''' Yes accepts the site for the session, No refuses the page and asks again next time.
+    ''' Yes accepts the site for the session, No refuses the page and asks again next time. True when
+    ''' the page goes on with its bad certificate.
     ''' </summary>
-    Public Shared Sub CertificateErrorHandler(ByVal window As Window, ByVal sender As Object, ByVal e As EO.WebBrowser.CertificateErrorEventArgs)
+    Public Shared Function CertificateErrorHandler(ByVal window As Window, ByVal sender As Object, ByVal e As EO.WebBrowser.CertificateErrorEventArgs) As Boolean
         Dim site As String = SiteOf(e.Url)
         If SSLCertificatesPermissions.IsAllowedUrl(site) Then
             e.Continue()
-            Return
+            Return True
         End If
         Dim answer As MessageBoxResult = MessageBox.Show(window, "The security certificate of " & site & " is not valid." & vbCrLf & "Do you want to open the page anyway?", App.Name, MessageBoxButton.YesNo, MessageBoxImage.Warning)
         If answer = MessageBoxResult.Yes Then
             SSLCertificatesPermissions.AllowAccessToSite(site)
             e.Continue()
-        Else
-            SSLCertificatesPermissions.AskPermissionEveryTime(site)
-            e.Cancel()
+            Return True
         End If
-    End Sub
+        SSLCertificatesPermissions.AskPermissionEveryTime(site)
+        e.Cancel()
+        Return False
+    End Function
 
     ''' <summary>
     ''' Shows why a page could not be loaded in place of the page. A private window does not show
