@@ -633,6 +633,14 @@ Public Class App
 
         End If
 
+        ' Options' "record history and delete it at the end of the session": the history since the start goes.
+        If GlobalVariables.g_bo_DeleteHistory_At_The_End Then
+            Dim cleaner As New Options()
+            cleaner.DeleteVisitedDomainsForInterval(GlobalVariables.g_dtmAppStartTime, Now)
+            Dim deleted As Long = cleaner.DeleteVisualHistoryForInterval(GlobalVariables.g_dtmAppStartTime, Now)
+            If GlobalVariables.g_bo_DisplayCleaningSummaryAtTheEnd Then MessageBox.Show("The history of this session was deleted: " & deleted & " visual history entries and the visited domains.", App.Name, MessageBoxButton.OK, MessageBoxImage.Information)
+        End If
+
         SaveBookmarksBarVisibilityToDatabase()
 
     End Sub

@@ -7,10 +7,10 @@ Public Enum SortType
     SortByQty
 End Enum
 
-''' <summary>The shapes of the tooltips.</summary>
+''' <summary>The shapes of the tooltips, as Options stores them.</summary>
 Public Enum enmToolTipStyle
-    ecsSquare
-    ecsRounded
+    ecsSquare = 1
+    ecsRounded = 2
 End Enum
 
 ''' <summary>What the certificate of a page's connection was found to be.</summary>

@@ -272,9 +272,12 @@ Partial Public Class MainWindow
         End If
     End Sub
 
+    ''' <summary>The chosen row: a saved value, the separator or one of the fill and clean commands.</summary>
     Private Sub UseInputField()
-        If ListInputFields.SelectedItem Is Nothing OrElse m_CurPage Is Nothing Then Return
-        m_CurPage.m_inputFields.UseWord(ListInputFields.SelectedItem.ToString(), m_CurPage.WebView)
-        PopUpInputFields.IsOpen = False
+        If m_CurPage IsNot Nothing Then m_CurPage.m_inputFields.Click(m_CurPage.WebView)
+    End Sub
+
+    Private Sub mnuBookmarks_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Call New BookmarksWindow With {.Owner = Me}.Show()
     End Sub
 End Class

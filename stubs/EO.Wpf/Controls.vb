@@ -76,7 +76,18 @@ Namespace EO.Wpf
             End RaiseEvent
         End Event
 
+        Private m_tabItemOverflowStrategy As TabItemOverflowStrategy
+
+        ''' <summary>How the tab headers are laid out when they do not fit in one row (see Primitives.TabStripPanel).</summary>
         Public Property TabItemOverflowStrategy As TabItemOverflowStrategy
+            Get
+                Return m_tabItemOverflowStrategy
+            End Get
+            Set(value As TabItemOverflowStrategy)
+                m_tabItemOverflowStrategy = value
+                If HeaderElement IsNot Nothing Then HeaderElement.InvalidateMeasure()
+            End Set
+        End Property
 
         ''' <summary>Asks for a new tab (NewItemRequested); a template's "new tab" button uses it.</summary>
         Public Shared ReadOnly NewItemCommand As New RoutedCommand("NewItem", GetType(TabControl))
@@ -294,7 +305,7 @@ Namespace EO.Wpf
     Public Class DockView
         Inherits ContentControl
 
-        Private m_selectedIndex As Integer = -1
+        Private m_selectedItem As DockItem
 
         Public ReadOnly Property Items As New System.Collections.ObjectModel.ObservableCollection(Of DockItem)
 
@@ -310,32 +321,29 @@ Namespace EO.Wpf
 
         Public Property SelectedItemIndex As Integer
             Get
-                Return m_selectedIndex
+                Return Items.IndexOf(m_selectedItem)
             End Get
             Set(value As Integer)
-                m_selectedIndex = If(value >= 0 AndAlso value < Items.Count, value, -1)
-                Content = SelectedItem
+                SelectedItem = If(value >= 0 AndAlso value < Items.Count, Items(value), Nothing)
             End Set
         End Property
 
         Public Property SelectedItem As DockItem
             Get
-                Return If(m_selectedIndex >= 0, Items(m_selectedIndex), Nothing)
+                Return m_selectedItem
             End Get
             Set(value As DockItem)
-                SelectedItemIndex = Items.IndexOf(value)
+                m_selectedItem = If(Items.Contains(value), value, Nothing)
+                Content = m_selectedItem
             End Set
         End Property
 
+        ''' <summary>The selected item stays selected while others come and go; without one, the last item is.</summary>
         Private Sub Items_CollectionChanged(ByVal sender As Object, ByVal e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
             For Each item As DockItem In Items
                 item.View = Me
             Next
-            If m_selectedIndex >= Items.Count OrElse (m_selectedIndex < 0 AndAlso Items.Count > 0) Then
-                SelectedItemIndex = Items.Count - 1
-            Else
-                Content = SelectedItem
-            End If
+            If m_selectedItem Is Nothing OrElse Not Items.Contains(m_selectedItem) Then SelectedItemIndex = Items.Count - 1
         End Sub
     End Class
 
@@ -434,7 +442,32 @@ Namespace EO.Wpf
         Private Sub New()
         End Sub
 
+        Private Shared s_theme As String
+        Private Shared s_dictionary As ResourceDictionary
+
+        ''' <summary>
+        ''' The application's theme: one of WPF's own theme dictionaries (Aero.NormalColor, Classic,
+        ''' Luna.Homestead, Luna.Metallic, Luna.NormalColor, Royale.NormalColor), merged into the
+        ''' application's resources in place of the one before; a name WPF has not leaves the look as it is.
+        ''' </summary>
         Public Shared Property AppTheme As String
+            Get
+                Return s_theme
+            End Get
+            Set(value As String)
+                Dim dictionary As ResourceDictionary
+                Try
+                    dictionary = New ResourceDictionary With {.Source = New Uri("/PresentationFramework." & value.Split("."c)(0) & ";v4.0.0.0;31bf3856ad364e35;component/themes/" & value & ".xaml", UriKind.Relative)}
+                Catch ex As IO.IOException
+                    Return
+                End Try
+                Dim merged As System.Collections.ObjectModel.Collection(Of ResourceDictionary) = Application.Current.Resources.MergedDictionaries
+                If s_dictionary IsNot Nothing Then merged.Remove(s_dictionary)
+                merged.Add(dictionary)
+                s_dictionary = dictionary
+                s_theme = value
+            End Set
+        End Property
     End Class
 
     Public NotInheritable Class UIElementHelper
@@ -472,8 +505,59 @@ Namespace EO.Wpf
 End Namespace
 
 Namespace EO.Wpf.Primitives
+    ''' <summary>
+    ''' The tab headers' panel: it lays them out as its tab control's TabItemOverflowStrategy says: Wrap
+    ''' in rows, Shrink in one row whose headers share the width, Clip in one row cut at the edge, Scroll
+    ''' in one row moved just as far as keeps the selected header in view.
+    ''' </summary>
     Public Class TabStripPanel
-        Inherits WrapPanel
+        Inherits Panel
+
+        Public Sub New()
+            ClipToBounds = True
+        End Sub
+
+        Protected Overrides Function MeasureOverride(ByVal availableSize As Size) As Size
+            For Each child As UIElement In InternalChildren
+                child.Measure(New Size(Double.PositiveInfinity, availableSize.Height))
+            Next
+            Return Layout(availableSize.Width, False)
+        End Function
+
+        Protected Overrides Function ArrangeOverride(ByVal finalSize As Size) As Size
+            Layout(finalSize.Width, True)
+            Return finalSize
+        End Function
+
+        ''' <summary>The extent of the headers in the given width; with arrange, they are placed too.</summary>
+        Private Function Layout(ByVal width As Double, ByVal arrange As Boolean) As Size
+            Dim owner As TabControl = TryCast(ItemsControl.GetItemsOwner(Me), TabControl)
+            Dim strategy As TabItemOverflowStrategy = If(owner Is Nothing, TabItemOverflowStrategy.Wrap, owner.TabItemOverflowStrategy)
+            Dim children As List(Of UIElement) = InternalChildren.Cast(Of UIElement)().ToList()
+            Dim total As Double = children.Sum(Function(c) c.DesiredSize.Width)
+            Dim rowHeight As Double = If(children.Count = 0, 0, children.Max(Function(c) c.DesiredSize.Height))
+            Dim scale As Double = If(strategy = TabItemOverflowStrategy.Shrink AndAlso total > width, width / total, 1)
+            Dim x As Double = 0
+            Dim y As Double = 0
+            If strategy = TabItemOverflowStrategy.Scroll AndAlso total > width Then
+                Dim selectedEnd As Double = 0
+                For Each c As UIElement In children
+                    selectedEnd += c.DesiredSize.Width
+                    If TypeOf c Is System.Windows.Controls.TabItem AndAlso DirectCast(c, System.Windows.Controls.TabItem).IsSelected Then Exit For
+                Next
+                x = -Math.Max(0, selectedEnd - width)
+            End If
+            For Each c As UIElement In children
+                Dim w As Double = c.DesiredSize.Width * scale
+                If strategy = TabItemOverflowStrategy.Wrap AndAlso x > 0 AndAlso x + w > width Then
+                    x = 0
+                    y += rowHeight
+                End If
+                If arrange Then c.Arrange(New Rect(x, y, w, rowHeight))
+                x += w
+            Next
+            Return New Size(If(Double.IsInfinity(width), total, Math.Min(total, width)), y + rowHeight)
+        End Function
     End Class
 End Namespace
 
