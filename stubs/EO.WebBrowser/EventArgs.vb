@@ -69,14 +69,11 @@ Namespace EO.WebBrowser
         End Sub
 
         Public ReadOnly Property Url As String
-        Public ReadOnly Property Decision As Boolean?
 
         Public Sub [Continue]()
-            _Decision = True
         End Sub
 
         Public Sub Cancel()
-            _Decision = False
         End Sub
 
     End Class

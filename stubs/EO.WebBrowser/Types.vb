@@ -38,11 +38,6 @@ Namespace EO.WebBrowser
         Audio
     End Enum
 
-    Public Enum ColorSchemeType
-        Light
-        Dark
-    End Enum
-
     Public Enum JSDialogType
         Alert
         Confirm
@@ -76,10 +71,7 @@ Namespace EO.WebBrowser
     Public Class Response
         Public Property ContentType As String = "text/html"
         Public ReadOnly Property OutputStream As New MemoryStream
-        Public ReadOnly Property Ended As Boolean
-
         Public Sub [End]()
-            _Ended = True
         End Sub
 
         Friend Function GetText() As String
@@ -124,10 +116,8 @@ Namespace EO.WebBrowser
         Public ReadOnly Property Script As String
         Public ReadOnly Property Result As Object
         Public ReadOnly Property Exception As Exception
-        Public ReadOnly Property IsDone As Boolean
 
         Friend Sub Complete(ByVal view As WebView)
-            _IsDone = True
             If TypeOf m_done Is ScriptCallDoneHandler Then
                 m_done.DynamicInvoke(view, New ScriptCallDoneEventArgs(Me))
             ElseIf m_done IsNot Nothing Then
@@ -137,7 +127,6 @@ Namespace EO.WebBrowser
 
 
         Public Sub Abort()
-            _IsDone = True
         End Sub
     End Class
 
@@ -299,14 +288,7 @@ Namespace EO.WebBrowser
     Public Class RequestPermissionEventArgs
         Inherits EventArgs
 
-        Public ReadOnly Property Allowed As Boolean
-
         Public Sub Allow()
-            _Allowed = True
-        End Sub
-
-        Public Sub Deny()
-            _Allowed = False
         End Sub
     End Class
 
@@ -382,20 +364,14 @@ Namespace EO.WebBrowser
         Public ReadOnly Property DialogType As JSDialogType
         Public ReadOnly Property MessageText As String
         Public ReadOnly Property DefaultPromptText As String
-        Public ReadOnly Property Accepted As Boolean?
-        Public ReadOnly Property PromptText As String
 
         Public Sub OK()
-            _Accepted = True
         End Sub
 
         Public Sub OK(ByVal promptText As String)
-            _Accepted = True
-            _PromptText = promptText
         End Sub
 
         Public Sub Cancel()
-            _Accepted = False
         End Sub
     End Class
 
@@ -409,7 +385,6 @@ Namespace EO.WebBrowser
 
         Public ReadOnly Property FunctionName As String
         Public ReadOnly Property Arguments As Object()
-        Public Property ReturnValue As Object
     End Class
 
     Public Class CommandEventArgs
@@ -473,10 +448,6 @@ Namespace EO.WebBrowser.DOM
         Public Function getElementsByName(ByVal name As String) As Element()
             Return m_elements.Where(Function(e) e.name = name).ToArray()
         End Function
-
-        Public Function getElementsByTagName(ByVal tagName As String) As Element()
-            Return m_elements.Where(Function(e) e.tagName = tagName.ToLowerInvariant()).ToArray()
-        End Function
     End Class
 
     Public Class Element
@@ -524,20 +495,14 @@ Namespace EO.WebEngine
         Public Property DisableSpellChecker As Boolean
         Public Property RemoteDebugPort As Integer
         Public Property AdditionalPluginsDirs As String()
-        Public ReadOnly Property CustomSchemes As New List(Of String)
-        Public ReadOnly Property DefaultBrowserOptions As BrowserOptions
-        Public ReadOnly Property ProprietaryMediaFormats As Boolean
 
         Public Sub SetDefaultBrowserOptions(ByVal options As BrowserOptions)
-            _DefaultBrowserOptions = options
         End Sub
 
         Public Sub AllowProprietaryMediaFormats()
-            _ProprietaryMediaFormats = True
         End Sub
 
         Public Sub RegisterCustomSchemes(ByVal schemes() As String)
-            CustomSchemes.AddRange(schemes)
         End Sub
     End Class
 
@@ -563,7 +528,6 @@ Namespace EO.WebEngine
         Public ReadOnly Property Name As String
         Public ReadOnly Property Options As EngineOptions
         Public Property AllowRestart As Boolean
-        Public ReadOnly Property IsRunning As Boolean = True
 
         Public ReadOnly Property CachePath As String
             Get
@@ -572,11 +536,9 @@ Namespace EO.WebEngine
         End Property
 
         Public Sub Start()
-            _IsRunning = True
         End Sub
 
         Public Sub [Stop](ByVal force As Boolean)
-            _IsRunning = False
         End Sub
 
         ''' <summary>Deletes the cache folder's contents; each policy clears all of it, since the stand-in keeps one version.</summary>
@@ -618,16 +580,11 @@ Namespace EO.Base
         End Sub
 
         Public Shared Property EnableEOWP As Boolean
-        Public Shared ReadOnly Property WorkerProcessExecutable As String
 
         Public Shared Event Exception As EventHandler(Of ExceptionEventArgs)
         Public Shared Event CrashDataAvailable As EventHandler(Of CrashDataEventArgs)
 
         Public Shared Sub InitWorkerProcessExecutable(ByVal path As String)
-            _WorkerProcessExecutable = path
-        End Sub
-
-        Public Shared Sub AddLicense(ByVal key As String)
         End Sub
     End Class
 End Namespace

@@ -277,13 +277,6 @@ Namespace EO.WebBrowser
             If m_url <> "" Then Navigate(m_url)
         End Sub
 
-        ''' <summary>The page's HTML as loaded.</summary>
-        Public ReadOnly Property Html As String
-            Get
-                Return m_html
-            End Get
-        End Property
-
         Public ReadOnly Property IsReady As Boolean
             Get
                 Return m_ready

@@ -561,11 +561,6 @@ Namespace EO.Wpf.Primitives
     End Class
 End Namespace
 
-Namespace EO.Wpf.Dock.Docking
-    Friend Class NamespaceAnchor
-    End Class
-End Namespace
-
 Namespace EO.Wpf.Localization
     Public MustInherit Class Locale
         Public MustOverride ReadOnly Property Name As String
