@@ -43,7 +43,7 @@ Namespace SautinSoft
         Public Function ConvertString(ByVal html As String) As String
             If OutputFormat = eOutputFormat.Docx Then
                 Return "<?xml version=""1.0"" encoding=""UTF-8"" standalone=""yes""?><?mso-application progid=""Word.Document""?><w:wordDocument xmlns:w=""http://schemas.microsoft.com/office/word/2003/wordml""><w:body>" &
-                    String.Concat(Paragraphs(html).Select(Function(p) "<w:p><w:r><w:t>" & SecurityElement(p) & "</w:t></w:r></w:p>")) & "</w:body></w:wordDocument>"
+                    WordParagraphs(Paragraphs(html)) & "</w:body></w:wordDocument>"
             End If
             Dim rtf As New StringBuilder("{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}\f0\fs22" & vbCrLf)
             For Each paragraph As String In Paragraphs(html)
@@ -67,16 +67,17 @@ Namespace SautinSoft
             Return s.Split(ChrW(10)).Select(Function(l) Regex.Replace(l, "\s+", " ").Trim()).Where(Function(l) l <> "").ToList()
         End Function
 
+        ''' <summary>The paragraphs as Word's w:p elements, the same in both of Word's XML forms.</summary>
+        Private Shared Function WordParagraphs(ByVal paragraphs As List(Of String)) As String
+            Return String.Concat(paragraphs.Select(Function(p) "<w:p><w:r><w:t xml:space=""preserve"">" & SecurityElement(p) & "</w:t></w:r></w:p>"))
+        End Function
+
         Private Shared Function MakeDocx(ByVal paragraphs As List(Of String)) As Byte()
-            Dim body As New StringBuilder
-            For Each paragraph As String In paragraphs
-                body.Append("<w:p><w:r><w:t xml:space=""preserve"">" & SecurityElement(paragraph) & "</w:t></w:r></w:p>")
-            Next
             Using stream As New MemoryStream()
                 Using zip As New ZipArchive(stream, ZipArchiveMode.Create)
                     Add(zip, "[Content_Types].xml", "<?xml version=""1.0"" encoding=""UTF-8""?><Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/><Override PartName=""/word/document.xml"" ContentType=""application/vnd.openxmlformats-officedocument.wordprocessingml.document.main+xml""/></Types>")
                     Add(zip, "_rels/.rels", "<?xml version=""1.0"" encoding=""UTF-8""?><Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument"" Target=""word/document.xml""/></Relationships>")
-                    Add(zip, "word/document.xml", "<?xml version=""1.0"" encoding=""UTF-8""?><w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body>" & body.ToString() & "</w:body></w:document>")
+                    Add(zip, "word/document.xml", "<?xml version=""1.0"" encoding=""UTF-8""?><w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body>" & WordParagraphs(paragraphs) & "</w:body></w:document>")
                 End Using
                 Return stream.ToArray()
             End Using
