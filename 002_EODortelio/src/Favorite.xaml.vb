@@ -396,10 +396,10 @@ Public Class FavoriteWindow
     End Sub
 
     Private Sub ListViewItem_PreviewMouseLeftButtonDown(sender As Object, e As Input.MouseButtonEventArgs)
-        ' Only a single selected row is opened. Multiple or no selection does nothing.
-        If Me.listViewFavorite.SelectedItems.Count = 1 Then
+        ' A plain click opens the row clicked. A Ctrl or Shift click, which selects several rows, does nothing.
+        If Keyboard.Modifiers = ModifierKeys.None Then
             Dim favoriteItem As ListViewItemTemplate = Nothing
-            favoriteItem = CType(Me.listViewFavorite.SelectedItems(0).Content, ListViewItemTemplate)
+            favoriteItem = CType(CType(sender, ListViewItem).Content, ListViewItemTemplate)
             Dim strURL As String = favoriteItem.Address
 
             Dim pageCollection As New Collection(Of SavedTab)

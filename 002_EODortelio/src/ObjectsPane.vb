@@ -13,6 +13,7 @@ Public Class ObjectsPane
 
     Public Sub Attach(ByVal page As WebPage)
         m_list.Items.Clear()
+        If page Is Nothing Then Return
         m_list.Items.Add("Url: " & page.WebView.Url)
         m_list.Items.Add("Title: " & page.WebView.Title)
         m_list.Items.Add("Domain: " & page.Domain)
