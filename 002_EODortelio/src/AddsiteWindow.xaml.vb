@@ -241,11 +241,13 @@ Partial Public Class AddSiteWindow
     End Sub
     ''' <summary>
     ''' Opens a new window owned by pOwner, kept out of the taskbar and sized to 90% of the owner.
+    ''' If a window is already open, it is focused and returned instead.
     ''' For example, a 1000 x 700 owner gives 900 x 630.
     ''' </summary>
     Public Shared Function Instance(pOwner As Window) As AddSiteWindow
         If Not IsNothing(m_AddSite) Then
             m_AddSite.Focus()
+            Return m_AddSite
         End If
         m_AddSite = New AddSiteWindow
         m_AddSite.Owner = pOwner
