@@ -173,7 +173,7 @@ Public Class Bookmark
             If s.StartsWith(separator) Then
                 s = s.Substring(separator.Length)
                 Dim rowIndex As String = ""
-                Do While Not s.StartsWith(separator)
+                Do While s.Length > 0 AndAlso Not s.StartsWith(separator)
                     rowIndex = rowIndex & s(0)
                     s = s.Substring(1)
                 Loop
