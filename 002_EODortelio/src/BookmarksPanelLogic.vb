@@ -256,6 +256,7 @@ Public Class BookmarksPanelLogic
             Loop
             rdr.Close()
             con.Close()
+            GetBookmarks()
         End If
     End Sub
 
@@ -271,6 +272,7 @@ Public Class BookmarksPanelLogic
         End If
 
         If webControl.Domain = "" Then
+            RemoveHandler webControl.DOMIsReadyEx, AddressOf DOMIsReadyEvent
             AddHandler webControl.DOMIsReadyEx, AddressOf DOMIsReadyEvent
         Else
             AddSiteToBookmarks2(webControl)
@@ -279,6 +281,7 @@ Public Class BookmarksPanelLogic
 
 
     Private Sub DOMIsReadyEvent(ByVal webControl As WebControlEx)
+        RemoveHandler webControl.DOMIsReadyEx, AddressOf DOMIsReadyEvent
         AddSiteToBookmarks2(webControl)
     End Sub
 
