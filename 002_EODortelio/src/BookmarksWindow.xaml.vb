@@ -27,6 +27,11 @@ Public Class BookmarksWindow
         Close()
     End Sub
 
+    Protected Overrides Sub OnClosed(e As System.EventArgs)
+        RemoveHandler App.Instance.m_bookmarksLogic.BookmarksChanged, AddressOf BookmarksChanged
+        MyBase.OnClosed(e)
+    End Sub
+
     Private Sub ReloadItemsNew()
 
         bookmarksGrid.RowDefinitions.Clear()
