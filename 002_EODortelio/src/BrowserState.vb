@@ -13,12 +13,34 @@ Public Class BrowserState
     Private m_firstSaveOfWindowsParams As Boolean = True
     Private m_queue As New Queue(Of BrowserStateTask)
     Private m_threadPool As New List(Of Threading.Thread)
+    Private m_lastThread As Threading.Thread = Nothing
+    Private m_previousThreads As New Dictionary(Of Threading.Thread, Threading.Thread)
+
+    ' Drops finished threads and remembers which thread was started before t.
+    Private Sub RecordOrder(ByVal t As Threading.Thread)
+        m_threadPool.RemoveAll(Function(th) Not th.IsAlive)
+        SyncLock m_previousThreads
+            m_previousThreads(t) = m_lastThread
+        End SyncLock
+        m_lastThread = t
+    End Sub
+
+    ' Waits for the thread started before the current one, then takes the semaphore.
+    Private Sub WaitForTurn()
+        Dim previous As Threading.Thread = Nothing
+        SyncLock m_previousThreads
+            m_previousThreads.TryGetValue(Threading.Thread.CurrentThread, previous)
+            m_previousThreads.Remove(Threading.Thread.CurrentThread)
+        End SyncLock
+        If previous IsNot Nothing Then previous.Join()
+        m_semaphore.WaitOne()
+    End Sub
 
 #Region "Changes within web pages' content"
     '----------------------------------------------------------------------------------------------
     Public Sub ChangeScrollBarsPositions(ByVal index As Integer, ByVal webView As EO.WebBrowser.WebView)
         ' Each change starts its own lowest-priority thread that only enqueues a task, so the
-        ' caller never waits on the semaphore. Thread start order does not fix enqueue order.
+        ' caller never waits on the semaphore. Each thread waits for the one started before it.
         Dim t As New Threading.Thread(AddressOf ChangeScrollBarsPositionsThread)
         t.Priority = Threading.ThreadPriority.Lowest
 
@@ -32,13 +54,14 @@ Public Class BrowserState
             param.ScrollY = scrollOffset.Y
         End If
 
+        RecordOrder(t)
         t.Start(param)
-        ' Every started thread is kept so that SaveRightNow can join it.
+        ' Every running thread is kept so that SaveRightNow can join it.
         m_threadPool.Add(t)
     End Sub
 
     Private Sub ChangeScrollBarsPositionsThread(ByVal param As NewScrollBarsPositionsParam)
-        m_semaphore.WaitOne()
+        WaitForTurn()
 
         m_queue.Enqueue(New BrowserStateTaskChangeScrollBarsPositions(param))
 
@@ -49,12 +72,13 @@ Public Class BrowserState
         Dim t As New Threading.Thread(AddressOf ChangeUrlThread)
         t.Priority = Threading.ThreadPriority.Lowest
         Dim param As New NewUrlParam With {.index = index, .newUrl = newUrl}
+        RecordOrder(t)
         t.Start(param)
         m_threadPool.Add(t)
     End Sub
 
     Private Sub ChangeUrlThread(ByVal param As NewUrlParam)
-        m_semaphore.WaitOne()
+        WaitForTurn()
 
         m_queue.Enqueue(New BrowserStateTaskChangeUrl(param))
 
@@ -65,12 +89,13 @@ Public Class BrowserState
         Dim t As New Threading.Thread(AddressOf ChangeZoomThread)
         t.Priority = Threading.ThreadPriority.Lowest
         Dim param As New NewZoomParam With {.index = index, .zoom = zoom}
+        RecordOrder(t)
         t.Start(param)
         m_threadPool.Add(t)
     End Sub
 
     Private Sub ChangeZoomThread(ByVal param As NewZoomParam)
-        m_semaphore.WaitOne()
+        WaitForTurn()
 
         m_queue.Enqueue(New BrowserStateTaskChangeZoom(param))
 
@@ -83,12 +108,13 @@ Public Class BrowserState
     Public Sub ClosePage(ByVal index As Integer)
         Dim t As New Threading.Thread(AddressOf ClosePageThread)
         t.Priority = Threading.ThreadPriority.Lowest
+        RecordOrder(t)
         t.Start(index)
         m_threadPool.Add(t)
     End Sub
 
     Private Sub ClosePageThread(ByVal index As Integer)
-        m_semaphore.WaitOne()
+        WaitForTurn()
 
         m_queue.Enqueue(New BrowserStateTaskClosePage(index))
 
@@ -99,12 +125,13 @@ Public Class BrowserState
         Dim t As New Threading.Thread(AddressOf OpenPageThread)
         t.Priority = Threading.ThreadPriority.Lowest
 
+        RecordOrder(t)
         t.Start(Nothing)
         m_threadPool.Add(t)
     End Sub
 
     Private Sub OpenPageThread(ByVal param As Object)
-        m_semaphore.WaitOne()
+        WaitForTurn()
 
         m_queue.Enqueue(New BrowserStateTaskOpenPage())
 
@@ -117,6 +144,7 @@ Public Class BrowserState
     Public Sub SaveDelayed()
         Dim t As New Threading.Thread(AddressOf SaveThread)
         t.Priority = Threading.ThreadPriority.Lowest
+        RecordOrder(t)
         t.Start(Nothing)
         m_threadPool.Add(t)
 
@@ -144,7 +172,7 @@ Public Class BrowserState
     End Sub
 
     Private Sub SaveThread(ByVal param As Object)
-        m_semaphore.WaitOne()
+        WaitForTurn()
 
         ' A delayed save applies at most 10 tasks per call, so 25 queued tasks need three calls.
         ' It never writes to the database.
@@ -184,6 +212,7 @@ Public Class BrowserState
 
                 Dim t As New Threading.Thread(AddressOf UpdateWindowParamsThread)
                 t.Priority = Threading.ThreadPriority.Lowest
+                RecordOrder(t)
                 t.Start(windowParams)
                 m_threadPool.Add(t)
             End If
@@ -191,7 +220,7 @@ Public Class BrowserState
     End Sub
 
     Private Sub UpdateWindowParamsThread(ByVal param As WindowParams)
-        m_semaphore.WaitOne()
+        WaitForTurn()
 
         m_queue.Enqueue(New BrowserStateTaskWindowDimensions(param))
 
