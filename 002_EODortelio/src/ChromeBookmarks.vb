@@ -64,6 +64,9 @@ Public Class ChromeBookmarks
                         Dim bk As Bookmark = New Bookmark()
                         If (Me.ReadBookmarkFromFile(bkmkFile, bk)) Then
                             result.Add(bk)
+                            While (bkmkFile.Length > 1 And bkmkFile(0) <> "{" And bkmkFile(0) <> "]")
+                                bkmkFile = bkmkFile.Substring(1)
+                            End While
                         Else
                             Exit While
                         End If
