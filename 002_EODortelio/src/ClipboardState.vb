@@ -18,7 +18,7 @@ Public Class ClipboardState
     ''' Puts text back only if Save found some; the flag reset makes a second Restore do nothing.
     ''' </summary>
     Public Sub Restore()
-        If m_containedText Then Clipboard.SetDataObject(m_previousText)
+        If m_containedText Then Clipboard.SetText(m_previousText, TextDataFormat.Html)
         m_containedText = False
     End Sub
 
