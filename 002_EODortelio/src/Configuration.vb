@@ -160,7 +160,7 @@ Public Class Configuration
 
             sw.WriteLine("<GI>")
 
-            sw.WriteLine(Space(4) & "<G>" & Name & "</G>")
+            sw.WriteLine(Space(4) & "<G>" & System.Security.SecurityElement.Escape(Name) & "</G>")
 
             Select Case BrowserWindow.WindowState
                 Case System.Windows.WindowState.Maximized
