@@ -93,8 +93,8 @@ Public Class ImageConverter
     Implements IValueConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert '' converts value to be fed to binded control i.e TO UI 
-        ' An empty path gives no image.
-        If value.ToString.Length > 0 Then
+        ' A null or empty path gives no image.
+        If value IsNot Nothing AndAlso value.ToString.Length > 0 Then
 
             Dim sFileName As String = CType(value, String)
 
@@ -102,15 +102,18 @@ Public Class ImageConverter
                 ' For example "C:\d\a.pdf" becomes "C:\d\\tmp_a.pdf", because "\\" is two literal
                 ' backslashes in a VB string.
                 sFileName = String.Format("{0}\\{1}_{2}", Path.GetDirectoryName(value), "tmp", Path.GetFileName(value))
-                If File.Exists(sFileName) = False Then System.IO.File.Create(sFileName)
+                If File.Exists(sFileName) = False Then System.IO.File.Create(sFileName).Dispose()
             End If
 
-            Dim bitDrawing As Bitmap = Icon.ExtractAssociatedIcon(sFileName).ToBitmap
+            Dim oIcon As Icon = Icon.ExtractAssociatedIcon(sFileName)
+            Dim bitDrawing As Bitmap = oIcon.ToBitmap
             Dim ms As New MemoryStream
 
             ' The icon bitmap is re-encoded as PNG in memory so that WPF can build an ImageSource
             ' from it.
             bitDrawing.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
+            bitDrawing.Dispose()
+            oIcon.Dispose()
 
             Return BitmapFrame.Create(ms)
         End If
