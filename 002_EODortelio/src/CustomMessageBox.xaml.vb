@@ -41,6 +41,8 @@ Partial Public Class CustomMessageBox
     Dim m_btnNo As Button
 
     Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
+        m_timer.Stop()
+        m_timer.Dispose()
         m_event.Set()
     End Sub
 
@@ -154,6 +156,6 @@ Partial Public Class CustomMessageBox
     End Sub
 
     Private Sub TimerElapsed(ByVal sender As Object, ByVal e As Timers.ElapsedEventArgs)
-        Close()
+        Dispatcher.BeginInvoke(New System.Action(AddressOf Close))
     End Sub
 End Class
