@@ -37,11 +37,10 @@ Public Class DBHandler
 
 		Dim cmd As OleDbCommand = GetCommand(pError)
 
-		cmd.CommandText = String.Format("SELECT [Qty] FROM [VisitedDomains] WHERE ([Domain] = '{0}')", Replace(domain, "'", "''"))
+		cmd.CommandText = String.Format("SELECT COUNT(*) FROM [VisitedDomains] WHERE ([Domain] = '{0}')", Replace(domain, "'", "''"))
 
-		' This reads Qty, not a row count, so a domain row whose Qty is 0 or below counts as
-		' absent and SaveVisitedSite inserts another row for that domain. A NULL Qty makes CLng
-		' throw, and that exception reaches the caller's Catch.
+		' This reads a row count, not Qty, so a domain row whose Qty is 0 or below still counts
+		' as present and SaveVisitedSite updates that row.
 		Dim count As Long = CLng(cmd.ExecuteScalar())
 		cmd.Connection.Close()
 
@@ -90,14 +89,14 @@ Public Class DBHandler
 			' Convert.ToInt32 rounds halves to the even neighbour, for example 110.5 becomes 110
 			' and 111.5 becomes 112.
 			Dim zoom As String = Convert.ToInt32(pVisitedSite.ZoomFactor).ToString()
+			If pVisitedSite.Url.Length > 250 Then
+				'safeguard, most probably something was wrong with this visited site, so its address is truncated
+				pVisitedSite.Url = pVisitedSite.Url.Substring(0, 250)
+			End If
 			If (CheckSiteExistsInDatabase(pVisitedSite.Url, pError)) Then
 				cmd.CommandText = String.Format("UPDATE [VisitedSites] SET [Qty] = [Qty] + 1, [Date] = '{0}', [Description] = '{1}', [Zoom] = {2} WHERE ([Address] = '{3}')", DateTime.Now, title, zoom, Replace(pVisitedSite.Url, "'", "''"))
 				result = cmd.ExecuteNonQuery()
 			Else
-				If pVisitedSite.Url.Length > 250 Then
-					'safeguard, most probably something was wrong with this visited site, so its address is truncated
-					pVisitedSite.Url = pVisitedSite.Url.Substring(0, 250)
-				End If
 				cmd.CommandText = String.Format("INSERT INTO [VisitedSites] ([Address], [Date], [Qty], [Description], [Domain], [Zoom]) VALUES ('{0}', '{1}', {2}, '{3}', '{4}', {5})", Replace(pVisitedSite.Url, "'", "''"), DateTime.Now, 1, title, Replace(pVisitedSite.Domain, "'", "''"), zoom)
 				result = cmd.ExecuteNonQuery()
 			End If
@@ -149,8 +148,9 @@ Public Class DBHandler
 	End Function
 
 	Public Function SaveConfig(ByVal pConfigGroup As SavedGroup, ByVal pSavedTabList As Collection(Of SavedTab), Optional ByVal pGroupId As Long = 0, Optional ByRef pError As System.Exception = Nothing) As Long
+		Dim cmd As OleDbCommand = Nothing
 		Try
-			Dim cmd As OleDbCommand = GetCommand(pError)
+			cmd = GetCommand(pError)
 			' OleDb requires every command on a connection with a pending transaction to carry
 			' that transaction, so this is set before any statement runs.
 			cmd.Transaction = cmd.Connection.BeginTransaction()
@@ -183,7 +183,7 @@ Public Class DBHandler
 					tab.Url = tab.Url.Substring(0, 250)
 				End If
 
-				cmd.CommandText = String.Format("INSERT INTO [tblFrame] ([GroupID], [Index], [Zoom], [Address], [ScrollX], [ScrollY]) VALUES ({0}, {1}, {2}, '{3}', {4}, {5})", pGroupId, tab.Idx, tab.ZoomFactor, tab.Url.ToString().Replace("'", "''"), tab.ScrollX, tab.ScrollY)
+				cmd.CommandText = String.Format("INSERT INTO [tblFrame] ([GroupID], [Index], [Zoom], [Address], [ScrollX], [ScrollY]) VALUES ({0}, {1}, {2}, '{3}', {4}, {5})", pGroupId, tab.Idx, tab.ZoomFactor.ToString(System.Globalization.CultureInfo.InvariantCulture), tab.Url.ToString().Replace("'", "''"), tab.ScrollX, tab.ScrollY)
 				result = cmd.ExecuteNonQuery()
 			Next
 
@@ -195,13 +195,18 @@ Public Class DBHandler
 			Return result
 		Catch ex As System.Exception
 			pError = ex
+			If cmd IsNot Nothing Then
+				If cmd.Transaction IsNot Nothing AndAlso cmd.Transaction.Connection IsNot Nothing Then cmd.Transaction.Rollback()
+				cmd.Connection.Close()
+			End If
 			Return -1
 		End Try
 	End Function
 
 	Public Function AutoSaveConfig(ByVal pConfigGroup As SavedGroup, ByVal pSavedTabList As Collection(Of SavedTab), Optional ByRef pError As System.Exception = Nothing) As Long
+		Dim cmd As OleDbCommand = Nothing
 		Try
-			Dim cmd As OleDbCommand = GetCommand(pError)
+			cmd = GetCommand(pError)
 			Dim groupId As Short = 0
 			Dim result As Long
 			cmd.Transaction = cmd.Connection.BeginTransaction()
@@ -247,6 +252,10 @@ Public Class DBHandler
 			Return result
 		Catch ex As System.Exception
 			pError = ex
+			If cmd IsNot Nothing Then
+				If cmd.Transaction IsNot Nothing AndAlso cmd.Transaction.Connection IsNot Nothing Then cmd.Transaction.Rollback()
+				cmd.Connection.Close()
+			End If
 			Return -1
 		End Try
 	End Function
@@ -468,8 +477,9 @@ Public Class DBHandler
 	End Function
 
 	Private Function LoadHomeGroupDB(ByVal pSQL As String, ByRef pTabs As Collection(Of SavedTab), ByRef pSearch As Collection(Of String), ByRef errorMessage As String, Optional ByRef pError As System.Exception = Nothing) As String
+		Dim cmd As OleDbCommand = Nothing
 		Try
-			Dim cmd As OleDbCommand = GetCommand(pError)
+			cmd = GetCommand(pError)
 			Dim address As String = String.Empty
 			cmd.CommandText = pSQL
 
@@ -571,6 +581,7 @@ Public Class DBHandler
 			Return address
 		Catch ex As System.Exception
 			pError = ex
+			If cmd IsNot Nothing Then cmd.Connection.Close()
 			Return Nothing
 		End Try
 	End Function
