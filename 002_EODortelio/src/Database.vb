@@ -9,6 +9,7 @@ Imports System.Windows.Controls
 Imports System.Data.Common
 Imports System.Linq
 Imports System.Security.Cryptography
+Imports System.Globalization
 
 Public Class Database
     Dim DBCon As New OleDbConnection(g_con_string)
@@ -101,7 +102,7 @@ Public Class Database
         Try
             dbConnection.Open()
 
-            Dim sSQL As String = "SELECT ID, Date, Address FROM VisitedSites WHERE boPictureCompleted=yes and [Date]>=#" & datefrom & "# and [Date]<=#" & DateAdd("s", 60, dateto) & "# order by [Date] asc"
+            Dim sSQL As String = "SELECT ID, Date, Address FROM VisitedSites WHERE boPictureCompleted=yes and [Date]>=#" & CDate(datefrom).ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "# and [Date]<=#" & DateAdd("s", 60, dateto).ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "# order by [Date] asc"
 
             Dim cmd As New OleDbCommand()
             cmd.Connection = dbConnection
@@ -159,8 +160,9 @@ Public Class Database
 
     Public Shared Function IsUrlAd(url As String) As Boolean
         Dim result As Boolean = False
+        Dim dbConnection As OleDbConnection = Nothing
         Try
-            Dim dbConnection = New OleDbConnection(g_con_string)
+            dbConnection = New OleDbConnection(g_con_string)
             dbConnection.Open()
 
             Dim domain = CleanAddress(url)
@@ -184,6 +186,10 @@ Public Class Database
                 End If
             End If
         Catch ex As Exception
+        Finally
+            If (dbConnection IsNot Nothing AndAlso dbConnection.State = ConnectionState.Open) Then
+                dbConnection.Close()
+            End If
         End Try
 
         Return result
@@ -649,6 +655,7 @@ NotAllowed:
 
     Public Sub SortByDate(ByVal box As ListBox)
         Try
+            If DBCon.State = ConnectionState.Open Then DBCon.Close()
             box.Items.Clear()
             DBCon.Open()
             DBCmd = New OleDbCommand("SELECT TOP 1000 [Address], [Date] FROM [VisitedSites] ORDER BY [Date] DESC", DBCon)
@@ -714,7 +721,7 @@ NotAllowed:
 
     Private Function CheckValidDate(date_str As String) As Boolean
         Try
-            date_str = date_str.Substring(0, 10)
+            date_str = date_str.Split(" "c)(0)
             Dim regex As System.Text.RegularExpressions.Regex = New System.Text.RegularExpressions.Regex("^\d{1,2}\/\d{1,2}\/\d{4}$")
             Dim match As Match = regex.Match(date_str)
 
@@ -885,7 +892,11 @@ NotAllowed:
                                     Dim sIcon As String = sSmallIcon
                                     If (String.IsNullOrWhiteSpace(sIcon)) Then
                                         'пробуем загрузить favicon.ico сайта
-                                        sIcon = GetUrlSource("http://www." & sDomain & "/favicon.ico")
+                                        Dim sFaviconUrl As String = "http://www." & sDomain & "/favicon.ico"
+                                        Try
+                                            If (Not String.IsNullOrWhiteSpace(GetUrlSource(sFaviconUrl))) Then sIcon = sFaviconUrl
+                                        Catch
+                                        End Try
                                     End If
 
                                     If (Not String.IsNullOrWhiteSpace(sIcon)) Then
