@@ -161,7 +161,10 @@ Partial Public Class DownloadsPane
             Dim info As DownloadItem = CType(obj, DownloadItem)
 
             If File.Exists(info.FullPath) Then
-                System.Diagnostics.Process.Start(info.FullPath)
+                Try
+                    System.Diagnostics.Process.Start(info.FullPath)
+                Catch ex As Exception
+                End Try
             Else
                 MessageBox.Show(Path.GetFileName(info.FullPath) + " file has been deleted from the saved location.")
             End If
@@ -186,8 +189,10 @@ Partial Public Class DownloadsPane
         Clipboard.SetDataObject(urllist)
     End Sub
     Private Sub mnuhClearHistory_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        ' Only the saved settings get an empty history; the in-memory history and its list are
-        ' left unchanged.
+        ' The in-memory history is emptied, its list refreshed, and the saved settings get an
+        ' empty history.
+        m_mainWindow.m_downloadHistory.Clear()
+        Me.lstDownloadhistory.Items.Refresh()
         My.Settings.DownloadHistory = DownloadHistory.Serialize(New DownloadHistory)
         My.Settings.Save()
     End Sub
