@@ -58,7 +58,7 @@ Public Class EmptyPageWithLinks
             BuildEmptyPage()
         Else
             Dim timeDiff As TimeSpan = DateTime.Now.Subtract(m_lastUpdateTime)
-            If timeDiff.Minutes > 5 Then
+            If timeDiff.TotalMinutes > 5 Then
                 BuildEmptyPage()
             End If
         End If
@@ -138,8 +138,11 @@ Public Class EmptyPageWithLinks
                         Else
                             Dim justCreated As Boolean = True
                             ' http://stackoverflow.com/questions/7350679/convert-a-bitmap-into-a-byte-array
-                            Dim medium As Image = ImageTools.ResizeWinFormsImage(New Bitmap(imagePath), New Windows.Size(160, 130))
-                            listItem.m_imageUrl = imageUrl & ImageTools.ImageToBase64String(medium)
+                            Using original As New Bitmap(imagePath)
+                                Using medium As Image = ImageTools.ResizeWinFormsImage(original, New Windows.Size(160, 130))
+                                    listItem.m_imageUrl = imageUrl & ImageTools.ImageToBase64String(medium)
+                                End Using
+                            End Using
                         End If
 
                         If Not clsIconIndicator.Icon Is Nothing Then
@@ -301,7 +304,6 @@ Public Class EmptyPageWithLinks
             nodeIcon.Attributes.ItemOf("src").Value = shortcut.m_icon
 
             Dim description As String = shortcut.m_description
-            ReplaceHTMLSymbols(description)
             If description.Length > 20 Then
                 description = description.Substring(0, 20) & " .."
             End If
