@@ -412,19 +412,21 @@ Public Class ExportSelectionAsPDF
                         Win32.GetWindowRect(wv.Handle, r)
                         Dim rect As Drawing.Rectangle = New Drawing.Rectangle(r.Left, r.Top, r.Right - r.Left, r.Bottom - r.Top)
 
-                        Dim bmp As New System.Drawing.Bitmap(rect.Width, rect.Height)
-                        Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp)
-                        ' CopyFromScreen copies whatever is currently drawn in that screen area,
-                        ' so anything covering the view is captured too. This runs on the UI
-                        ' thread with no worker.
-                        g.CopyFromScreen(New System.Drawing.Point(rect.Left, rect.Top), System.Drawing.Point.Empty, bmp.Size)
+                        Using bmp As New System.Drawing.Bitmap(rect.Width, rect.Height)
+                            Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp)
+                                ' CopyFromScreen copies whatever is currently drawn in that screen area,
+                                ' so anything covering the view is captured too. This runs on the UI
+                                ' thread with no worker.
+                                g.CopyFromScreen(New System.Drawing.Point(rect.Left, rect.Top), System.Drawing.Point.Empty, bmp.Size)
 
-                        bmp.Save(strFileName, System.Drawing.Imaging.ImageFormat.Bmp)
+                                bmp.Save(strFileName, System.Drawing.Imaging.ImageFormat.Bmp)
+                            End Using
+                        End Using
+
+                        MsgBox("Saved successfully to " + Chr(34) + strFileName + Chr(34), vbInformation, "Creating a screen-shot of the page")
                     Catch ex As Exception
-                        MsgBox(ex.Message, MsgBoxStyle.Critical Or MsgBoxStyle.Question Or MsgBoxStyle.SystemModal, "Exception")
+                        MsgBox(ex.Message, MsgBoxStyle.Critical Or MsgBoxStyle.SystemModal, "Exception")
                     End Try
-
-                    MsgBox("Saved successfully to " + Chr(34) + strFileName + Chr(34), vbInformation, "Creating a screen-shot of the page")
                 End If
             End If
 
