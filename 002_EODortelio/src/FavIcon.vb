@@ -24,8 +24,8 @@ Public Class FavIcon
         End If
 
         Dim res As Boolean = clsDBHandler.SaveFavicon(url, m_webView.Favicon, domain)
-        If exc IsNot Nothing Then
-            MessageBox.Show("Failed to save Visited Site favorite icon", "Configuration", App.Name, MessageBoxImage.None, MessageBoxImage.Error)
+        If Not res AndAlso domain <> "" Then
+            MessageBox.Show("Failed to save Visited Site favorite icon", "Configuration", MessageBoxButton.OK, MessageBoxImage.Error)
         End If
     End Sub
 End Class
