@@ -42,9 +42,9 @@ Partial Public Class FavoriteEdit
         End If
     End Sub
     Private Sub UpdateFavorites()
-        ' AddedOn is written from m_dateValue, set in SetID, as invariant yyyy-MM-dd HH:mm
+        ' AddedOn is written from the CreatedOn box, checked on Save, as invariant yyyy-MM-dd HH:mm
         ' whatever the user culture.
-        Dim strDate As String = m_dateValue.ToString("yyyy-MM-dd HH:mm", CultureInfo.InvariantCulture)
+        Dim strDate As String = CDate(txtCreatedOn.Text).ToString("yyyy-MM-dd HH:mm", CultureInfo.InvariantCulture)
         ' Single quotes are doubled so the text stays inside the SQL string literal, e.g. O'Brien
         ' becomes O''Brien.
         Dim strSQL As String = "UPDATE [Favorites] SET [Address] = '" & txtAddress.Text.Replace("'", "''") & "', [Description] = '" & txtDesc.Text.Replace("'", "''") & "', [AddedOn] = '" & strDate & "' WHERE [ID] = " & m_ID
