@@ -78,7 +78,7 @@ Partial Public Class FindTextWindow
     ''' <summary>
     ''' Match case is read only when a session starts, so the old session is dropped here.
     ''' </summary>
-    Private Sub chkMatchCase_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles chkMatchCase.Checked
+    Private Sub chkMatchCase_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles chkMatchCase.Checked, chkMatchCase.Unchecked
         StopSearch()
     End Sub
 
