@@ -180,7 +180,7 @@ Partial Public Class HomePagesScheduler
                     End If
                 End If
             End If
-            TestItem = CType(lstFU.Items(nNewItemNumber), ListBoxItem)
+            If lstFU.Items.Count > nNewItemNumber Then TestItem = CType(lstFU.Items(nNewItemNumber), ListBoxItem)
         End While
         cmd.Connection.Close()
 
@@ -239,6 +239,8 @@ Partial Public Class HomePagesScheduler
             grd(k).Text = rs.GetString(rs.GetOrdinal("Address"))
             grd(k).Tag = rs.GetString(rs.GetOrdinal("Tag"))
         End While
+        rs.Close()
+        cmd.Connection.Close()
 
     End Sub
 
@@ -501,7 +503,7 @@ Partial Public Class HomePagesScheduler
             If lstFavorites.SelectedItem Is Nothing Then Exit Sub
             Dim tmpUri As New System.Uri("pack://application:,,,/Resources/dragIcon.cur")
             Dim tmpImage As New System.Windows.Controls.Image() With {.Source = New System.Windows.Media.Imaging.BitmapImage(tmpUri)}
-            Me.Cursor = tmpImage.Cursor
+            Me.Cursor = New System.Windows.Input.Cursor(New IO.MemoryStream(My.Resources.DragIcon))
 
             ' Get the items to be dragged
             Dim j As Integer
@@ -549,7 +551,7 @@ Partial Public Class HomePagesScheduler
 
         If lstFUMouseIsDownOnListBoxItem Then
             If lstFU.SelectedItem Is Nothing Then Exit Sub
-            Me.Cursor = ImageTools.GetResourceControlsImage("DragIcon.cur").Cursor
+            Me.Cursor = New System.Windows.Input.Cursor(New IO.MemoryStream(My.Resources.DragIcon))
 
             ' Get the items to be dragged
             Dim j As Integer
