@@ -309,9 +309,9 @@ Public Class HypertouchArea
         End If
     End Sub
     Private Sub WebView_UrlChanged(sender As Object, e As EventArgs)
-        ' Refreshes the box from m_sLastAddress, the last address given to URL, not from the
-        ' WebView's own Url.
-        m_txtUrl.Text = URL
+        ' Refreshes the box from the WebView's own Url, so links and redirects show the page now
+        ' loaded.
+        m_txtUrl.Text = m_webControl.WebView.Url
     End Sub
     Private Sub WebView_KeyDown(sender As Object, e As EO.WebBrowser.WndMsgEventArgs)
         ' 256 is WM_KEYDOWN and 27 is VK_ESCAPE. Each Esc press flips the mode, and so does each
