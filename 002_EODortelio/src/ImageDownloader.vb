@@ -18,8 +18,8 @@ Public Class ImageDownloader
         If Not m_scriptCallResult Is Nothing Then
             m_scriptCallResult.Abort()
         End If
-        ' Every call adds another handler. Both branches only assign fields, so a duplicate
-        ' handler repeats the same assignment.
+        ' Any handler from a previous call is removed first, so only one handler is attached.
+        RemoveHandler webView.JSExtInvoke, AddressOf WebView_JSExtInvoke
         AddHandler webView.JSExtInvoke, AddressOf WebView_JSExtInvoke
 
         ' The state is reset at once, before the queued script has run.
@@ -67,17 +67,18 @@ Public Class ImageDownloader
         scriptContent = scriptContent & "var images = document.images;" & ControlChars.NewLine
         scriptContent = scriptContent & "for (var i=0; i<images.length; i++)" & ControlChars.NewLine
         scriptContent = scriptContent & "{" & ControlChars.NewLine
-        scriptContent = scriptContent & "    images[i].removeEventListener(""onmouseover"", image_enter);"
-        scriptContent = scriptContent & "    images[i].removeEventListener(""onmouseenter"", image_enter);"
-        scriptContent = scriptContent & "    images[i].removeEventListener(""onmouseleave"", mouse_leave);"
+        scriptContent = scriptContent & "    images[i].onmouseover = null;"
+        scriptContent = scriptContent & "    images[i].onmouseenter = null;"
+        scriptContent = scriptContent & "    images[i].onmouseleave = null;"
 
-        scriptContent = scriptContent & "    images[i].removeEventListener(""onmouseout"", mouse_leave);"
+        scriptContent = scriptContent & "    images[i].onmouseout = null;"
         scriptContent = scriptContent & "}" & ControlChars.NewLine
 
         Dim myScriptCall As String = scriptContent
         ' This call is not stored, so AttachEventsToImages cannot abort it. The state below is
         ' cleared without waiting for it.
         webView.QueueScriptCall(myScriptCall)
+        RemoveHandler webView.JSExtInvoke, AddressOf WebView_JSExtInvoke
         m_imageURL = ""
         m_isOverImage = False
     End Sub
