@@ -36,7 +36,7 @@ Module ImageTools
         Catch ex As System.ArgumentException
 
         End Try
-        ms.Close()
+        If img Is Nothing Then ms.Close()
 
         Return img
     End Function
@@ -194,23 +194,25 @@ Module ImageTools
 
         bImg = New System.Windows.Media.Imaging.BitmapImage()
         fs = System.IO.File.OpenRead(tempFileName)
-        bImg.BeginInit()
-        bImg.StreamSource = fs
-        bImg.EndInit()
-        System.Windows.Clipboard.SetImage(bImg)
+        Try
+            bImg.BeginInit()
+            bImg.StreamSource = fs
+            bImg.EndInit()
+            System.Windows.Clipboard.SetImage(bImg)
+        Finally
+            fs.Close()
+            fs.Dispose()
 
-        fs.Close()
-        fs.Dispose()
-
-        ' The temporary file is deleted in both cases once the image is on the clipboard.
-        File.Delete(tempFileName)
+            ' The temporary file is deleted in both cases once the image is on the clipboard.
+            File.Delete(tempFileName)
+        End Try
     End Sub
 
     Public Function LoadSystemDrawingImageFromFile(fileName As String) As Image
         Dim img As Image
         Dim fs As FileStream
         fs = System.IO.File.OpenRead(fileName)
-        img = Image.FromStream(fs)
+        img = Image.FromStream(New MemoryStream(File.ReadAllBytes(fileName)))
         fs.Close()
         Return img
     End Function
@@ -290,7 +292,7 @@ Module ImageTools
         paletteColors.Add(System.Windows.Media.Colors.Green)
         Dim myPalette As New System.Windows.Media.Imaging.BitmapPalette(paletteColors)
 
-        Dim myStream As New FileStream("new.bmp", FileMode.Create)
+        Dim myStream As New FileStream(fileName, FileMode.Create)
 
         Dim myBmpEncoder As New System.Windows.Media.Imaging.BmpBitmapEncoder()
         ' Frames list need one or more frames
