@@ -99,7 +99,7 @@ Public Class ExportManager
     End Sub
 
     Private Sub Export(ByVal param As ExportBase)
-        m_text = m_text.Replace(vbLf, vbCrLf)
+        m_text = m_text.Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf)
 
         param.m_html = m_html
         param.m_text = m_text
@@ -194,7 +194,7 @@ Public Class ExportBase
             Dim cutOffLocation As Integer = theSubstring.Length
             theURLAsString = theURLAsString.Substring(cutOffLocation)
 
-            theURLAsString = theURLAsString.Replace("%20", " ")
+            theURLAsString = System.Uri.UnescapeDataString(theURLAsString)
 
             Return theHTMLToRtf.ConvertFile(theURLAsString, outputFileName)
         End If
@@ -316,7 +316,12 @@ Public Class ExportBase
         ElseIf e.Argument(0) = "ExportPageToHTML" Then
             Try
                 Dim ex As Exception = Nothing
-                IO.File.WriteAllText(e.Argument(1), GetUrlSource(e.Argument(2), ex))
+                Dim strSource As String = GetUrlSource(e.Argument(2), ex)
+                If ex IsNot Nothing Then
+                    e.Result = "Error: " + ex.Message
+                    Return
+                End If
+                IO.File.WriteAllText(e.Argument(1), strSource)
             Catch ex As Exception
                 e.Result = "Error: " + ex.Message
                 Return
