@@ -157,7 +157,7 @@ Partial Public Class LoadConfiguration
             mnuDelete.IsEnabled = lstConfig.SelectedItem IsNot Nothing And Not lstConfig.SelectedItem.Content.IsSponsoredGroup
         Else
             mnuLoad.IsEnabled = False
-            mnuNewGroup.IsEnabled = False
+            mnuNewGroup.IsEnabled = True
             mnuRename.IsEnabled = False
             mnuDelete.IsEnabled = False
         End If
@@ -229,7 +229,7 @@ Partial Public Class LoadConfiguration
 
     Private Sub lstConfig_KeyUp(sender As System.Object, e As System.Windows.Input.KeyEventArgs)
         ' The Delete key goes through the same confirmation as the menu.
-        If e.Key = Input.Key.Delete And lstConfig.SelectedItem IsNot Nothing Then
+        If e.Key = Input.Key.Delete AndAlso lstConfig.SelectedItem IsNot Nothing AndAlso Not lstConfig.SelectedItem.Content.IsSponsoredGroup Then
             mnuDelete_Click(Nothing, Nothing)
         End If
     End Sub
