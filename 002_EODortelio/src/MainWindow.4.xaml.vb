@@ -218,11 +218,11 @@ Partial Public Class MainWindow : Inherits Window : Implements IMyWindow
             Try
 
                 ' When the window exists, it is restored from minimized and sent to the search
-                ' string followed directly by the selection, with no encoding.
+                ' string followed directly by the URL-encoded selection.
                 m_referencesWindow.WindowState = WindowState.Normal
                 m_referencesWindow.SearchSting = GlobalVariables.g_s_ReferencesQueryString
                 m_referencesWindow.SelectedSting = SelectedString
-                m_referencesWindow.m_WebView.Url = m_referencesWindow.SearchSting & SelectedString
+                m_referencesWindow.m_WebView.Url = m_referencesWindow.SearchSting & Uri.EscapeDataString(SelectedString)
             Catch ex As Exception
             End Try
 
@@ -458,6 +458,11 @@ Partial Public Class MainWindow : Inherits Window : Implements IMyWindow
             RemoveHandler page.WebView.RenderUnresponsive, AddressOf WebView_RenderUnresponsive
             RemoveHandler page.WebView.RequestPermissions, AddressOf WebView_RequestPermissions
             RemoveHandler page.WebView.UrlChanged, AddressOf WebView_UrlChanged
+            RemoveHandler page.WebView.GotFocus, AddressOf WebView_GotFocus
+            RemoveHandler page.WebView.IsReadyChanged, AddressOf WebView_IsReadyChanged
+            RemoveHandler page.WebView.MouseClick, AddressOf WebView_MouseClick
+            RemoveHandler page.WebView.MouseDown, AddressOf WebView_MouseDown
+            RemoveHandler page.WebView.ZoomFactorChanged, AddressOf WebView_ZoomFactorChanged
 
             RemoveHandler page.WebControl.DOMIsReady, AddressOf WebViewTool_DOMIsReady
 
