@@ -307,8 +307,8 @@ Partial Public Class MainWindow
 
     Private Sub LoadCompletedThread2(view As WebView)
         If m_displayHostDomain Then
-            If Not String.IsNullOrEmpty(view.Url) Then
-                MessageBox.Show(String.Format("Host is {0}", m_Pages(mainTabs.SelectedIndex).Domain), App.Name,
+            If Not String.IsNullOrEmpty(view.Url) AndAlso GetPageByWebView(view) IsNot Nothing Then
+                MessageBox.Show(String.Format("Host is {0}", GetPageByWebView(view).Domain), App.Name,
                     MessageBoxButton.OK,
                     MessageBoxImage.Information)
             End If
@@ -644,7 +644,7 @@ Partial Public Class MainWindow
             If m_closing = True Then
                 Return
             End If
-            Dispatcher.BeginInvoke(DispatcherPriority.SystemIdle, New ThreadStart(AddressOf LoadTabsSlowlyTimerEvent2))
+            Dispatcher.Invoke(DispatcherPriority.SystemIdle, New ThreadStart(AddressOf LoadTabsSlowlyTimerEvent2))
             Thread.Sleep(m_slowlyLoadedTabsDelay)
         End While
     End Sub
@@ -828,8 +828,8 @@ Partial Public Class MainWindow
         If pUrl.Length > 250 Then pUrl = pUrl.Substring(0, 250)
         Dim result As Boolean = db.SaveFavicon(pUrl, pFavicon, domain)
 
-        If exceptionResult IsNot Nothing Then
-            MessageBox.Show("Failed to save Visited Site favorite icon", "Configuration", CType(App.Name, MessageBoxButton), MessageBoxImage.None, CType(16, MessageBoxResult))
+        If Not result AndAlso domain <> "" Then
+            MessageBox.Show("Failed to save Visited Site favorite icon", "Configuration", MessageBoxButton.OK, MessageBoxImage.Error)
         End If
     End Sub
 
@@ -897,7 +897,7 @@ Partial Public Class MainWindow
             Dim ptWindowLocation As Point
             ptWindowLocation = New Point()
             If WindowState = System.Windows.WindowState.Maximized Then
-                ptWindowLocation.X = 0
+                ptWindowLocation.X = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width - Width
                 ptWindowLocation.Y = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Height
             Else
                 ptWindowLocation.X = Left
