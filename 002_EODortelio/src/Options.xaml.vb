@@ -159,25 +159,29 @@ Public Class Options
         ' inserted so far remain.
         Dim strSQL = "DELETE FROM [ForbiddenWords]"
         Dim myCommand As New OleDbCommand(strSQL, myConnection)
-        myCommand.ExecuteNonQuery()
+        Try
+            myCommand.ExecuteNonQuery()
 
-        Dim arr = Split(txtWordsToIgnore.Text, vbCrLf)
-        ' g_s_BlockedWords receives every split entry, blanks included, while only non-blank
-        ' entries reach the table. Empty text gives one empty entry and an empty table.
-        ReDim g_s_BlockedWords(UBound(arr))
-        For l = 0 To UBound(arr)
-            g_s_BlockedWords(l) = arr(l)
-            If Trim(g_s_BlockedWords(l)) > "" And g_s_BlockedWords(l) <> vbCrLf Then
-                ' OLE DB placeholders are positional; the name "@Word" is not matched.
-                strSQL = "INSERT INTO [ForbiddenWords] ([Word]) VALUES (?)"
-                myCommand = New OleDbCommand(strSQL, myConnection)
-                myCommand.Parameters.AddWithValue("@Word", arr(l))
-                myCommand.ExecuteNonQuery()
-            End If
-        Next l
-        myCommand.Dispose()
+            Dim arr = Split(txtWordsToIgnore.Text, vbCrLf)
+            ' g_s_BlockedWords receives every split entry, blanks included, while only non-blank
+            ' entries reach the table. Empty text gives one empty entry and an empty table.
+            ReDim g_s_BlockedWords(UBound(arr))
+            For l = 0 To UBound(arr)
+                g_s_BlockedWords(l) = arr(l)
+                If Trim(g_s_BlockedWords(l)) > "" And g_s_BlockedWords(l) <> vbCrLf Then
+                    ' OLE DB placeholders are positional; the name "@Word" is not matched.
+                    strSQL = "INSERT INTO [ForbiddenWords] ([Word]) VALUES (?)"
+                    myCommand.Dispose()
+                    myCommand = New OleDbCommand(strSQL, myConnection)
+                    myCommand.Parameters.AddWithValue("@Word", arr(l))
+                    myCommand.ExecuteNonQuery()
+                End If
+            Next l
+        Finally
+            myCommand.Dispose()
 
-        myConnection.Close()
+            myConnection.Close()
+        End Try
 
     End Sub
 
@@ -726,7 +730,7 @@ L0:
                     If (System.DateTime.Compare(dtmDate, dtmFromDate) >= 0) And (System.DateTime.Compare(dtmDate, dtmToDate) <= 0) Then
                         On Error Resume Next
                         System.IO.File.Delete(filePath)
-                        On Error GoTo 0
+                        On Error GoTo L0
                     End If
                 End If
 
@@ -763,6 +767,8 @@ L0:
         Exit Function
 
 L0:
+        If Not myReader1 Is Nothing Then myReader1.Close()
+        myConnection2.Close()
         DeleteVisualHistoryForInterval = lngRecordsDeleted
     End Function
 
