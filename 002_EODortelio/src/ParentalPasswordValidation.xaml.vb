@@ -19,6 +19,7 @@ Partial Public Class ParentalPasswordValidation
         Dim ppvPassword As New ParentalPasswordValidation
         ppvPassword.Owner = owner
         ppvPassword.ShowDialog()
+        ppvPassword.Close()
 
         Return ppvPassword.boolReturnVal
     End Function
