@@ -103,8 +103,11 @@ Public Class QuotationLogic
         m_prevHTMLQuote = s
         Dim doc As XmlDocument = Sgml.HtmlDoc.GetDoc(s)
         Dim node As XmlNode = doc.FirstChild 'HTML
+        If (node Is Nothing) OrElse (node.ChildNodes(1) Is Nothing) OrElse (node.ChildNodes(1).FirstChild Is Nothing) Then
+            Return False
+        End If
 
-        Dim tmp As String = node.ChildNodes(1).FirstChild.Value
+        Dim tmp As String = If(node.ChildNodes(1).FirstChild.Value, "")
         Dim sourceUrlText As String = "SourceURL:"
 
         srcQuote.m_source = ""
@@ -124,13 +127,19 @@ Public Class QuotationLogic
 
         node = node.ChildNodes(1).FirstChild 'HEAD
 
-        While node.Name.ToLower <> "html"
+        While node IsNot Nothing AndAlso node.Name.ToLower <> "html"
             node = node.NextSibling
         End While
+        If (node Is Nothing) Then
+            Return False
+        End If
         node = node.FirstChild 'BODY
-        While node.Name.ToLower <> "body"
+        While node IsNot Nothing AndAlso node.Name.ToLower <> "body"
             node = node.NextSibling
         End While
+        If (node Is Nothing) Then
+            Return False
+        End If
         'END SOURCE URL AND SOURCE
         srcQuote.m_html = node.InnerXml
         srcQuote.m_text = node.InnerText
@@ -168,6 +177,7 @@ Public Class QuotationLogic
         End If
 
         If (Not ((img.Width <> m_prevImageSize.Width) Or (img.Height <> m_prevImageSize.Height))) Then
+            img.Dispose()
             Return False
         End If
 
@@ -182,6 +192,7 @@ Public Class QuotationLogic
         srcQuote.m_html = "<img src=" + """data:image/png;base64," + base64String + """ />"
         m_prevImageSize.Width = img.Width
         m_prevImageSize.Height = img.Height
+        img.Dispose()
         Return True
     End Function
 
