@@ -175,12 +175,12 @@ Public Class Quote
     End Function
 
     Public Function DateTimeToStr() As String
-        Return m_date.ToString("yyyy-MM-dd hh:mm:ss")
+        Return m_date.ToString("yyyy-MM-dd HH:mm:ss")
     End Function
 
     Public Sub SaveQuoteToDB()
+        Dim con As New OleDbConnection
         Try
-            Dim con As New OleDbConnection
             Dim cmd As New OleDbCommand
 
             con = New OleDbConnection(g_con_quotes_string)
@@ -213,6 +213,8 @@ Public Class Quote
 
         Catch ex As Exception
             System.Windows.MessageBox.Show(ex.ToString, App.Name, System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Error)
+        Finally
+            con.Dispose()
         End Try
         ' The quote's text and HTML are cleared whether or not the insert succeeded.
         m_text = ""
@@ -361,7 +363,7 @@ Public Class Quote
                                value_(j) >= "0"c And value_(j) <= "9"c)
                             j += 1
                         End While
-                        value_ = value_.Replace(value_.Substring(i, j - i), "0")
+                        value_ = value_.Substring(0, i) & "0" & value_.Substring(j)
                         attr.Value = value_
                     End If
                     Exit For
