@@ -63,8 +63,8 @@ Partial Public Class ReferencesWindow
 
 
         ' Handlers are attached before this first navigation so its events are seen. The
-        ' selection is appended to the search prefix as is, without encoding.
-        m_WebView.Url = SearchSting + SelectedSting
+        ' selection is appended to the search prefix URL-encoded.
+        m_WebView.Url = SearchSting + Uri.EscapeDataString(SelectedSting)
 
     End Sub
 
@@ -72,6 +72,7 @@ Partial Public Class ReferencesWindow
         RemoveHandler m_WebView.BeforeContextMenu, AddressOf WebView_BeforeContextMenu
         RemoveHandler m_WebView.BeforeRequestLoad, AddressOf WebView_BeforeRequestLoad
         RemoveHandler m_WebView.CertificateError, AddressOf WebView_CertificateErrorHandler
+        RemoveHandler m_WebView.MouseDown, AddressOf WebView_MouseDown
         RemoveHandler m_WebView.MouseEnter, AddressOf WebView_MouseEnter
         RemoveHandler m_WebView.NewWindow, AddressOf WebView_NewWindow
         RemoveHandler m_WebView.UrlChanged, AddressOf WebView_UrlChanged
@@ -206,7 +207,7 @@ Partial Public Class ReferencesWindow
         ' An empty selection navigates to the search prefix alone. SelectedSting is
         ' overwritten, so later searches use the newest selection.
         SelectedSting = m_ReferencesScriptCall.Result.ToString()
-        m_WebView.Url = SearchSting + SelectedSting
+        m_WebView.Url = SearchSting + Uri.EscapeDataString(SelectedSting)
     End Sub
 
     Public Function GetWebView() As WebView Implements IMyWindow.GetWebView
