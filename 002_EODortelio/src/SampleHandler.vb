@@ -68,15 +68,16 @@ Public Class SampleHandler
             Dim bufferToRead(1024 - 1) As Byte
             ' The name must match the embedded resource's manifest name. If no such resource
             ' exists the stream is Nothing.
-            Dim resStr = GetType(SampleHandler).Assembly.GetManifestResourceStream("EO.Dortelio.EmbeddedPage.htm")
-            ' Copies the resource in 1 KB chunks until Read returns 0.
-            Do
-                Dim nReadBytes As Integer = resStr.Read(bufferToRead, 0, bufferToRead.Length)
-                If nReadBytes <= 0 Then
-                    Exit Do
-                End If
-                response.OutputStream.Write(bufferToRead, 0, nReadBytes)
-            Loop
+            Using resStr = GetType(SampleHandler).Assembly.GetManifestResourceStream("EO.Dortelio.EmbeddedPage.htm")
+                ' Copies the resource in 1 KB chunks until Read returns 0.
+                Do
+                    Dim nReadBytes As Integer = resStr.Read(bufferToRead, 0, bufferToRead.Length)
+                    If nReadBytes <= 0 Then
+                        Exit Do
+                    End If
+                    response.OutputStream.Write(bufferToRead, 0, nReadBytes)
+                Loop
+            End Using
 
         Else
             ' This repeats the decision made in Match, and the two must stay in step. Ending the
@@ -126,15 +127,17 @@ Public Class SampleHandler
             .Add("Accept", "*/*")
         End With
 
-        Dim strm As Stream = wc.OpenRead(request.Url)
-        Dim bufferToRead(1024 - 1) As Byte
-        Do
-            Dim nReadBytes As Integer = strm.Read(bufferToRead, 0, bufferToRead.Length)
-            If nReadBytes <= 0 Then
-                Exit Do
-            End If
-            response.OutputStream.Write(bufferToRead, 0, nReadBytes)
-        Loop
+        Using strm As Stream = wc.OpenRead(request.Url)
+            Dim bufferToRead(1024 - 1) As Byte
+            Do
+                Dim nReadBytes As Integer = strm.Read(bufferToRead, 0, bufferToRead.Length)
+                If nReadBytes <= 0 Then
+                    Exit Do
+                End If
+                response.OutputStream.Write(bufferToRead, 0, nReadBytes)
+            Loop
+        End Using
+        wc.Dispose()
 
     End Sub
 
@@ -244,7 +247,7 @@ Public Class SampleHandler
                         ' anywhere is left alone.
                         If Not value.Contains("lazy") Then
                             Dim insertString As String = " lazy"
-                            page = page.Insert(valueStartIndex, insertString)
+                            page = page.Insert(valueStartIndex + value.Length, insertString)
                             ' offset pointer
                             tagStartIndex = tagStartIndex + insertString.Length
                         End If
@@ -290,7 +293,7 @@ Public Class SampleHandler
             Dim imgStr As String = "img"
             ' At least one character must follow "img" so the caller can read past the name. Any
             ' tag name that starts with img matches.
-            If index + imgStr.Length < page.Length And
+            If index + imgStr.Length < page.Length AndAlso
                 page.Substring(index, imgStr.Length).ToLower = imgStr Then
                 index = index + 3
                 isTagImg = True
