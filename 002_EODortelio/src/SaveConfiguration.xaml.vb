@@ -53,7 +53,7 @@ Public Class SaveConfiguration
 
     Private Sub btnSave_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
 
-        If txtConfigName.Text.Length = 0 Then
+        If txtConfigName.Text.Trim.Length = 0 Then
             MessageBox.Show("The Configuration Name can not be blank", "Configuration", MessageBoxButton.OK, MessageBoxImage.Exclamation)
             txtConfigName.Focus()
             Return
@@ -74,6 +74,7 @@ Public Class SaveConfiguration
 
         If ex IsNot Nothing Then
             MessageBox.Show(ex.Message, App.Name, MessageBoxButton.OK, MessageBoxImage.Error)
+            Return
         End If
 
         If OldGroupName.Length > 0 And Result <> 0 Then
@@ -159,11 +160,11 @@ Public Class SaveConfiguration
 
     Private Sub SaveConfiguration_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
 
+        txtConfigName.Text = OldGroupName
         txtConfigName.Focus()
         txtConfigName.SelectAll()
         ' Save starts disabled and is enabled only after a key press changes the name.
         btnSave.IsEnabled = False
-        txtConfigName.Text = OldGroupName
 
     End Sub
 
