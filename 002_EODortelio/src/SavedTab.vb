@@ -74,11 +74,11 @@ Public Class SavedTab
     ''' </summary>
     Public Shared Function ReadList(ByVal dr As OleDbDataReader) As ObservableCollection(Of SavedTab)
         Dim tItems As New ObservableCollection(Of SavedTab)
-        Dim pIdx As Int16
-        Dim pUrl As String = String.Empty
         While dr.Read
+            Dim pIdx As Long = 0
+            Dim pUrl As String = String.Empty
             If Not dr.IsDBNull(0) Then
-                pIdx = CType(dr.GetValue(0), Int16)
+                pIdx = CType(dr.GetValue(0), Long)
             End If
             If Not dr.IsDBNull(dr.GetOrdinal("Address")) Then
                 pUrl = dr.GetString(dr.GetOrdinal("Address"))
