@@ -22,8 +22,9 @@ Partial Public Class SearchEngine
                 .Owner = pOwner
             End With
         End If
-        m_Instance.ShowDialog()
-        Return m_Instance
+        Dim shown As SearchEngine = m_Instance
+        shown.ShowDialog()
+        Return shown
     End Function
 
     ''' <summary>
