@@ -58,10 +58,10 @@ Public Class SelectSearchEngine
         End While
       End If
     Catch ex As Exception
-
+      MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Sources")
     End Try
 
-    rdr.Close()
+    If rdr IsNot Nothing Then rdr.Close()
     Connection.Close()
 
   End Sub
@@ -146,10 +146,13 @@ Public Class SelectSearchEngine
         End While
       End If
     Catch ex As Exception
-
+      MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Sources")
+      If rdr IsNot Nothing Then rdr.Close()
+      Connection.Close()
+      Exit Sub
     End Try
 
-    rdr.Close()
+    If rdr IsNot Nothing Then rdr.Close()
     Connection.Close()
     g_s_ParallelSearch_String1 = m_s_SearchString1
     g_s_ParallelSearch_String2 = m_s_SearchString2
