@@ -346,7 +346,8 @@ Class StartupOption
     Private Sub TaskLoadParallelSearch()
         ' The search text is read when the task runs, not when Enter was pressed, and is passed
         ' even if empty.
-        App.Instance.m_startupLogic.m_mainWindow.Dispatcher.BeginInvoke(New ParameterizedThreadStart(AddressOf App.Instance.m_startupLogic.m_mainWindow.LoadParallelSearch), txtSearch.Text)
+        Dim searchText As String = CStr(txtSearch.Dispatcher.Invoke(New Func(Of String)(Function() txtSearch.Text)))
+        App.Instance.m_startupLogic.m_mainWindow.Dispatcher.BeginInvoke(New ParameterizedThreadStart(AddressOf App.Instance.m_startupLogic.m_mainWindow.LoadParallelSearch), searchText)
         m_continueActionsThread = False
     End Sub
 
@@ -408,11 +409,11 @@ Public Class StartupLogic
         WndTemp.SetStartupInfo(info)
         ChangeTooltipsSettings()
 
-        ' Pollers on the startup thread test this flag before dispatching to m_mainWindow.
-        m_mainWindowIsReady = True
-
         m_mainWindows.Add(WndTemp)
         m_mainWindow = WndTemp
+
+        ' Pollers on the startup thread test this flag before dispatching to m_mainWindow.
+        m_mainWindowIsReady = True
         ' Pumps this thread's messages until ShutDownThreads calls InvokeShutdown, so the thread
         ' lives as long as the window.
         System.Windows.Threading.Dispatcher.Run()
