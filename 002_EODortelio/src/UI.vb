@@ -36,6 +36,7 @@ Public Class UI
     Private m_menuInfo As EO.WebBrowser.ContextMenuInfo
     Private m_mousePoint As New System.Drawing.Point
     Private m_isOverImage As Boolean = False
+    Private m_menuPending As Boolean = False
 
     Private m_dispatcher As System.Windows.Threading.Dispatcher
 
@@ -249,6 +250,7 @@ Public Class UI
         m_menu = New System.Windows.Controls.ContextMenu
         m_needPasteMenuItem = True
         m_menuInfo = e.MenuInfo
+        m_menuPending = True
         ' The menu is not shown here. It opens only after the queued script calls back into
         ' WebView_JSExtInvoke.
         DelayedShowContextMenu(webView)
@@ -401,6 +403,11 @@ Public Class UI
 
     Public Sub MenuDownloadImageClick(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim fileName As String = m_imageURL
+        If fileName.StartsWith("data:") Then
+            fileName = "image"
+        Else
+            fileName = fileName.Split("?"c, "#"c)(0)
+        End If
         ' The file name is the text after the last "/". With no "/" the whole string is kept. For
         ' example, "a/b/pic.png.cf.webp" becomes "pic.png.cf.webp".
         Dim lastIdx As Integer = fileName.LastIndexOf("/")
@@ -428,8 +435,13 @@ Public Class UI
             If m_imageURL.StartsWith("data:image") Then
                 Dim s As String = "base64,"
                 Dim idx As Integer = m_imageURL.IndexOf(s)
-                m_imageURL = m_imageURL.Substring(idx + s.Length)
-                Dim bytes As Byte() = Convert.FromBase64String(m_imageURL)
+                Dim bytes As Byte()
+                If idx >= 0 Then
+                    m_imageURL = m_imageURL.Substring(idx + s.Length)
+                    bytes = Convert.FromBase64String(m_imageURL)
+                Else
+                    bytes = System.Text.Encoding.UTF8.GetBytes(Uri.UnescapeDataString(m_imageURL.Substring(m_imageURL.IndexOf(",") + 1)))
+                End If
                 Dim stream = IO.File.Create(dialog.FileName)
 
                 stream.Write(bytes, 0, bytes.Length)
@@ -587,7 +599,7 @@ Public Class UI
         js = js & "       else if (s == ""iframe"")" & vbNewLine
         js = js & "           return true;" & vbNewLine
         js = js & "       else if ( s == ""div"")" & vbNewLine
-        js = js & "            if (document.activeElement.contentEditable) " & vbNewLine
+        js = js & "            if (document.activeElement.isContentEditable) " & vbNewLine
         js = js & "                return true;" & vbNewLine
         js = js & "   }" & vbNewLine
         js = js & "   return false;" & vbNewLine
@@ -721,11 +733,12 @@ Public Class UI
     Public Sub WebView_JSExtInvoke(ByVal sender As Object, ByVal e As EO.WebBrowser.JSExtInvokeArgs)
         If e.FunctionName = "onmouseenter" Then
         ElseIf e.FunctionName = "onmouseleave" Then
-        ElseIf e.FunctionName = "ShowContextMenu" Then
+        ElseIf e.FunctionName = "ShowContextMenu" AndAlso m_menuPending Then
+            m_menuPending = False
             ' Argument 0 is the paste flag and argument 1 is the image URL, in the order the
             ' script sends them.
             m_needPasteMenuItem = CBool(e.Arguments(0))
-            m_imageURL = CStr(e.Arguments(1))
+            m_imageURL = If(m_isOverImage, CStr(e.Arguments(1)), "")
             CreateContextMenuFromJSCall()
         End If
     End Sub
