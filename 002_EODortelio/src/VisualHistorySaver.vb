@@ -135,7 +135,11 @@ Public Class VisualHistorySaver
                     ' Screenshot
                     bmp = m_webView.Capture(True)
                     If Not bmp Is Nothing Then
-                        SaveBMP(bmp, isScrrenShotAllowed, iID, bHttps)
+                        Try
+                            SaveBMP(bmp, isScrrenShotAllowed, iID, bHttps)
+                        Finally
+                            bmp.Dispose()
+                        End Try
                     End If
                 End If
 
@@ -187,8 +191,9 @@ Public Class VisualHistorySaver
         Dim sPath2 As String = sPath & ".jpg"
         If isScrrenShotAllowed = -1 Then
             ' For -1 the captured bitmap is not used.
-            Dim image As System.Drawing.Bitmap = New System.Drawing.Bitmap(App.ExeDir & "\No image.jpg")
-            image.Save(sPath2, System.Drawing.Imaging.ImageFormat.Jpeg)
+            Using image As System.Drawing.Bitmap = New System.Drawing.Bitmap(App.ExeDir & "\No image.jpg")
+                image.Save(sPath2, System.Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
         End If
 
         If isScrrenShotAllowed = 1 Then
