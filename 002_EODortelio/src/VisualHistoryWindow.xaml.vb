@@ -259,9 +259,10 @@ err_handler:
                     Dim bi = ImageTools.GetResourceImageFromImages("Http screenshots.jpg")
                     pic.Source = bi
                     pic.Tag = id
+                Else
+                    pic.Source = Nothing
+                    pic.Tag = ""
                 End If
-                pic.Source = Nothing
-                pic.Tag = ""
             End If
         Else
             pic.Source = Nothing
@@ -281,7 +282,7 @@ err_handler:
             txtFrom.Text = DateTime.Now.ToString("yyyy-MM-dd 00:00:00")
         End If
         If Not IsDate(txtTo.Text) Then
-            txtTo.Text = Format(Now, "yyyy/MM/dd hh:mm:ss")
+            txtTo.Text = Format(Now, "yyyy/MM/dd HH:mm:ss")
         End If
 
         Dim dtFrom As DateTime = CDate(txtFrom.Text)
@@ -685,9 +686,10 @@ err_handler:
         Dim result As Boolean = False
         Try
             If File.Exists(sPicPath) Then
-                Dim screenshot As New System.Drawing.Bitmap(sPicPath)
-                Dim https = ImageTools.GetResourceImageFromImagesAsDrawingImage("Https screenshots.jpg")
-                If screenshot.Width = https.Width And screenshot.Height = https.Height Then result = True
+                Using screenshot As New System.Drawing.Bitmap(sPicPath)
+                    Dim https = ImageTools.GetResourceImageFromImagesAsDrawingImage("Https screenshots.jpg")
+                    If screenshot.Width = https.Width And screenshot.Height = https.Height Then result = True
+                End Using
             End If
         Catch ex As Exception
 
@@ -712,11 +714,9 @@ err_handler:
 
             Dim screenshot As New System.Drawing.Bitmap(path)
             Dim https = ImageTools.GetResourceImageFromImagesAsDrawingImage("Https screenshots.jpg")
-            If screenshot.Width = https.Width And screenshot.Height = https.Height Then
-                Return True
-            Else
-                Return False
-            End If
+            Dim isHttps As Boolean = (screenshot.Width = https.Width And screenshot.Height = https.Height)
+            screenshot.Dispose()
+            Return isHttps
         Else
             Return False
         End If
@@ -746,10 +746,11 @@ err_handler:
     Private Sub lstVisitedSites_MouseMove(sender As Object, e As MouseEventArgs) Handles lstVisitedSites.MouseMove
 
         On Error GoTo err_handler
-        Dim mousePosition As Point = e.GetPosition(Me)
+        Dim mousePosition As Point = e.GetPosition(lstVisitedSites)
         Dim lb As ItemsControl = lstVisitedSites
         Dim obj As IInputElement = lstVisitedSites.InputHitTest(mousePosition) ' Hit testing element
-        Dim idx As Int32 = lstVisitedSites.Items.IndexOf(lstVisitedSites.InputHitTest(mousePosition)) ' Finding item ordinal number
+        Dim container As DependencyObject = ItemsControl.ContainerFromElement(lstVisitedSites, TryCast(obj, DependencyObject))
+        Dim idx As Int32 = If(container Is Nothing, -1, lstVisitedSites.ItemContainerGenerator.IndexFromContainer(container)) ' Finding item ordinal number
 
         If idx > -1 Then
             lstVisitedSites.SelectedIndex = idx
