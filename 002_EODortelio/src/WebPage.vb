@@ -127,9 +127,11 @@ Public Class WebPage : Inherits DependencyObject
     End Sub
 
     Public Sub GoForward()
-        ' Moves forward one entry before the browser navigates, so the index tracks the browser's
-        ' position.
-        m_indexOfVisitedPage += 1
+        ' Moves forward one entry, when there is one, before the browser navigates, so the index
+        ' tracks the browser's position.
+        If m_indexOfVisitedPage < m_savedHistoryOfShortcutPages.Count - 1 Then
+            m_indexOfVisitedPage += 1
+        End If
         m_webControl.WebView.GoForward()
     End Sub
 
@@ -437,7 +439,7 @@ Public Class WebPage : Inherits DependencyObject
         If m_quote.m_isMagicCopyMode = True Then
             If OptionsForQuotesInsertionWindow.g_bo_ShowFileNameAfterPasteToFile = True Then
                 Dim s As String = "Quotes have been saved to " + m_quote.HtmlFilePath
-                MessageBox.Show(s, App.Name, MessageBoxButton.OK, MessageBoxImage.Error)
+                MessageBox.Show(s, App.Name, MessageBoxButton.OK, MessageBoxImage.Information)
             End If
         End If
     End Sub
@@ -623,7 +625,7 @@ Public Class WebPage : Inherits DependencyObject
         ' The page stops counting as a shortcut page before the search URL loads. The query is
         ' appended trimmed, but it is remembered and sent as it was typed.
         m_isShortcutsPage = False
-        WebView.LoadUrl(searchEngine + query.Trim)
+        WebView.LoadUrl(searchEngine + Uri.EscapeDataString(query.Trim))
         RememberSearchQuery(query)
         WebViewTool.SendSearchRequest(query)
     End Sub
@@ -666,7 +668,11 @@ Public Class Win32API
     Public Declare Function GetWindowText Lib "user32" Alias "GetWindowTextA" _
     (ByVal hwnd As IntPtr, ByVal lpString As System.Text.StringBuilder, ByVal cch As Integer) As Integer
 
-    Public Declare Function GetTickCount Lib "kernel32" Alias "GetTickCount" () As Long
+    Private Declare Function GetTickCountNative Lib "kernel32" Alias "GetTickCount" () As UInteger
+
+    Public Shared Function GetTickCount() As Long
+        Return GetTickCountNative()
+    End Function
 
     ''' <summary>
     ''' These are PlaySound flags and can be combined with Or. SND_ASYNC returns without waiting for
