@@ -35,6 +35,10 @@ Public Class clsDB
             _dataAdapter.Fill(dt)
             conn.Close()
         Catch ex As Exception
+            System.Diagnostics.Trace.WriteLine(ex.ToString())
+            If conn IsNot Nothing Then
+                conn.Close()
+            End If
         End Try
         Return dt
     End Function
