@@ -31,6 +31,7 @@ Public Class clsFavorite
         ' With a URL but no domain yet, saving waits for the DOM to be ready so that Domain and
         ' Favicon are filled in.
         If webControl.Domain = "" Then
+            RemoveHandler webControl.DOMIsReadyEx, AddressOf DOMIsReadyEvent
             AddHandler webControl.DOMIsReadyEx, AddressOf DOMIsReadyEvent
         Else
             AddSiteToFavorites2(webControl, favoriteWindow)
@@ -38,6 +39,7 @@ Public Class clsFavorite
     End Sub
 
     Private Shared Sub DOMIsReadyEvent(webControl As WebControlEx)
+        RemoveHandler webControl.DOMIsReadyEx, AddressOf DOMIsReadyEvent
         AddSiteToFavorites2(webControl, m_favoriteWindow)
     End Sub
 
@@ -74,7 +76,7 @@ Public Class clsFavorite
         ' result is the number of rows inserted. It is 0 when Add found the address already saved.
         If result > 0 Then
             Win32API.MessageBoxTimeOut(IntPtr.Zero, "Added to favorites", App.Name, CType(MsgBoxStyle.Information + MsgBoxStyle.OkOnly, UInteger) + &H40000UI, 0, 1000)
-            If FavoriteWindow.Visible Then
+            If favoriteWindow IsNot Nothing AndAlso favoriteWindow.Visible Then
                 If Not IsNothing(favoriteWindow) Then
                     favoriteWindow.RefreshList()
                 End If
