@@ -80,9 +80,11 @@ Public Class clsRecent
 
             m_dataTable = New DataTable
 
-            adapter.Fill(m_dataTable)
-
-            m_connection.Close()
+            Try
+                adapter.Fill(m_dataTable)
+            Finally
+                m_connection.Close()
+            End Try
 
         Else
             QueryDefault()
