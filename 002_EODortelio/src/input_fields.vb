@@ -347,13 +347,14 @@ Public Class InputFields
 
         Dim mycommand As New OleDbCommand(strSQL, connection)
         mycommand.Parameters.AddWithValue("@Domain", Trim(m_webControl.Domain))
-        mycommand.Parameters.AddWithValue("@FieldName", Trim(elem.id))
+        mycommand.Parameters.AddWithValue("@FieldName", If(Trim(elem.id) = "", Trim(elem.name), Trim(elem.id)))
         Dim reader As OleDbDataReader = mycommand.ExecuteReader
         If reader.HasRows Then
             If reader.Read() Then
                 sRes = reader.GetString(3)
             End If
         End If
+        reader.Close()
 
         Return sRes
     End Function
@@ -370,13 +371,14 @@ Public Class InputFields
 
         Dim mycommand As New OleDbCommand(strSQL, connection)
         mycommand.Parameters.AddWithValue("@Domain", Trim(m_webControl.Domain))
-        mycommand.Parameters.AddWithValue("@FieldName", Trim(elem.id))
+        mycommand.Parameters.AddWithValue("@FieldName", If(Trim(elem.id) = "", Trim(elem.name), Trim(elem.id)))
         Dim reader As OleDbDataReader = mycommand.ExecuteReader
         If reader.HasRows Then
             If reader.Read() Then
                 sRes = reader.GetString(3)
             End If
         End If
+        reader.Close()
 
         Return sRes
     End Function
@@ -471,7 +473,7 @@ Public Class InputFields
         Dim i As Integer
 
         i = m_parentWindow.ListInputFields.SelectedIndex
-        If m_parentWindow.ListInputFields.SelectedIndex <> -1 Then
+        If i <> -1 And i < m_parentWindow.ListInputFields.Items.Count - 4 Then
             RemoveInputFieldValue(fieldName, CStr(m_parentWindow.ListInputFields.SelectedItem))
             m_parentWindow.ListInputFields.Items.RemoveAt(m_parentWindow.ListInputFields.SelectedIndex)
         End If
@@ -489,8 +491,10 @@ Public Class InputFields
         Else
             ShowMenu()
             If IsMenuOpened() Then
-                Win32.SetCursorPos(CInt(m_parentWindow.PopUpInputFields.HorizontalOffset + 10), _
-                                CInt(m_parentWindow.PopUpInputFields.VerticalOffset + 10))
+                Dim screenPoint As System.Windows.Point = m_parentWindow.PointToScreen( _
+                    New System.Windows.Point(m_parentWindow.PopUpInputFields.HorizontalOffset + 10, _
+                                             m_parentWindow.PopUpInputFields.VerticalOffset + 10))
+                Win32.SetCursorPos(CInt(screenPoint.X), CInt(screenPoint.Y))
             End If
         End If
     End Sub
@@ -691,13 +695,14 @@ Public Class InputFields
 
             For Each ctrl As InputField In m_ctrlsValues
                 ' A field is saved only when domain, name and value are non-empty, and its row is
-                ' keyed by its id.
+                ' keyed by its id, or by its name when the id is empty.
                 If Trim(strDomain) > "" And Trim(ctrl.name) > "" And Trim(ctrl.value) > "" Then
+                    Dim sFieldKey As String = If(Trim(ctrl.id) = "", Trim(ctrl.name), Trim(ctrl.id))
                     myCommand.CommandText = "select FieldID from SavedFields where [Domain]=? and [FieldName]=? and [TextValue]=?;"
                     myCommand.Parameters.Clear()
                     myCommand.Parameters.AddWithValue("@Domain", Trim(strDomain))
-                    myCommand.Parameters.AddWithValue("@FieldName", Trim(ctrl.id))
-                    myCommand.Parameters.AddWithValue("@TextValue", ctrl.value)
+                    myCommand.Parameters.AddWithValue("@FieldName", sFieldKey)
+                    myCommand.Parameters.AddWithValue("@TextValue", Trim(ctrl.value))
                     myCommand.Connection = myConnection
                     ' An error on one field is swallowed so the remaining fields are still saved.
                     Try
@@ -707,7 +712,7 @@ Public Class InputFields
                             myReader.Close()
                             myCommand.CommandText = "update SavedFields set qty=qty+1, dat=now(), TextValue=? where FieldID=?"
                             myCommand.Parameters.Clear()
-                            myCommand.Parameters.AddWithValue("@TextValue", ctrl.value)
+                            myCommand.Parameters.AddWithValue("@TextValue", Trim(ctrl.value))
                             myCommand.Parameters.AddWithValue("@FieldID", FieldID)
 
                             myCommand.ExecuteNonQuery()
@@ -716,7 +721,7 @@ Public Class InputFields
                             myCommand.CommandText = "insert into SavedFields ([Domain], FieldName,TextValue,Dat,Qty) values (?,?,?,now(),1)"
                             myCommand.Parameters.Clear()
                             myCommand.Parameters.AddWithValue("@Domain", Trim(strDomain))
-                            myCommand.Parameters.AddWithValue("@FieldName", Trim(ctrl.id))
+                            myCommand.Parameters.AddWithValue("@FieldName", sFieldKey)
                             myCommand.Parameters.AddWithValue("@TextValue", Trim(ctrl.value))
 
                             myCommand.ExecuteNonQuery()
@@ -742,7 +747,7 @@ Public Class InputFields
         Dim strSQL As String = "select TOP 5 * from SavedFields where [Domain]=?" +
                                " and TextValue like ?" +
                                " and FieldName = ?" +
-                               " ORDER BY Qty;"
+                               " ORDER BY Qty Desc;"
 
         Dim db As OleDbConnection
         db = New OleDbConnection(GlobalVariables.g_con_string)
