@@ -136,7 +136,7 @@ Module modMain
             oCmd.ExecuteNonQuery()
             oCmd.Parameters.Clear()
 
-            oCmd.CommandText = "UPDATE Options SET g_boToolTip_FontSize = " & TooltipFont.Size
+            oCmd.CommandText = "UPDATE Options SET g_boToolTip_FontSize = " & TooltipFont.Size.ToString(System.Globalization.CultureInfo.InvariantCulture)
             oCmd.ExecuteNonQuery()
 
             oCmd.CommandText = "UPDATE Options SET g_boToolTip_FontStrikethrough = " & TooltipFont.Strikeout
@@ -360,24 +360,27 @@ L0:
 
         oConn = New System.Data.OleDb.OleDbConnection(g_con_string)
         oConn.Open()
-        strSQL = "SELECT Word FROM [ForbiddenWords] ORDER BY [Word]"
-        oCmd = New System.Data.OleDb.OleDbCommand(strSQL, oConn)
+        Try
+            strSQL = "SELECT Word FROM [ForbiddenWords] ORDER BY [Word]"
+            oCmd = New System.Data.OleDb.OleDbCommand(strSQL, oConn)
 
-        oRS = oCmd.ExecuteReader
-        ' For a SELECT, RecordsAffected is -1, so this first ReDim makes an empty array, and the
-        ' loop grows it by one slot per row. Three words end up in slots 0 to 2, and no rows leave
-        ' UBound at -1.
-        ReDim g_s_BlockedWords(oRS.RecordsAffected)
-        intI = 0
-        While oRS.Read()
-            If intI > UBound(g_s_BlockedWords) Then ReDim Preserve g_s_BlockedWords(intI)
-            g_s_BlockedWords(intI) = oRS(0)
-            intI += 1
-        End While
+            oRS = oCmd.ExecuteReader
+            ' For a SELECT, RecordsAffected is -1, so this first ReDim makes an empty array, and the
+            ' loop grows it by one slot per row. Three words end up in slots 0 to 2, and no rows leave
+            ' UBound at -1.
+            ReDim g_s_BlockedWords(oRS.RecordsAffected)
+            intI = 0
+            While oRS.Read()
+                If intI > UBound(g_s_BlockedWords) Then ReDim Preserve g_s_BlockedWords(intI)
+                g_s_BlockedWords(intI) = oRS(0)
+                intI += 1
+            End While
 
-        oRS.Close()
-        oCmd.Dispose()
-        oConn.Close()
+            oRS.Close()
+            oCmd.Dispose()
+        Finally
+            oConn.Close()
+        End Try
     End Sub
 #End Region
 
@@ -435,6 +438,8 @@ L0:
 ' The normal path returns before this point; after an error a message box is shown and the default
 ' False is returned.
 L0:
+        If oRS IsNot Nothing Then oRS.Close()
+        If oConn IsNot Nothing Then oConn.Close()
         MsgBox("Error in IsDomainCorrect function: " & Err.Description, MsgBoxStyle.Critical, "Problem")
     End Function
 
