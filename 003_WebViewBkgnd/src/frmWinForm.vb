@@ -94,6 +94,7 @@ Partial Public Class frmWinForm
                 frmWb.PictureBox1.Focus()
                 'Makes the form "owned" instead "parented". This allow it to be moved to a different screen
                 frmWb.Show(win1)
+                win1.ReleaseHandle()
                 ' Location set before Show is not kept unless StartPosition is Manual, so the
                 ' requested bounds are applied again through the handle once the window exists.
                 MoveWindow(frmWb.Handle, LeftPos, TopPos, WidthForm, HeightForm, True)
@@ -154,6 +155,7 @@ Partial Public Class frmWinForm
 
         ' Handle new windows events
         AddHandler m_WebView.NewWindow, AddressOf NewWindowEventHandler
+        AddHandler m_WebView.UrlChanged, Sub(s As Object, ev As EventArgs) m_txtURL.Text = m_WebView.Url
 
         'Database load
         Try
@@ -161,7 +163,7 @@ Partial Public Class frmWinForm
             ' BeforeNavigate then blocks nothing and still records every visit.
             FillDatabase()
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
 
         'Handle BeforeNavigate to determine when to blacklist pages
@@ -424,6 +426,7 @@ Partial Public Class frmWinForm
             ' The system list is checked before the user list; a match in either stops the page,
             ' and blocked pages are never recorded.
             If result.Count() <> 0 Then
+                e.Cancel = True
                 m_WebView.StopLoad() 'Neutralize website loading
                 Exit Sub
             End If
@@ -433,6 +436,7 @@ Partial Public Class frmWinForm
              Select row
 
             If result1.Count() <> 0 Then
+                e.Cancel = True
                 m_WebView.StopLoad() 'Neutralize website loading
                 Exit Sub
             End If
