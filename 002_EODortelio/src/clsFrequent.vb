@@ -55,8 +55,11 @@ Public Class clsFrequent
             Dim command As New OleDbCommand(strSql, m_connection)
             Dim oda As New OleDbDataAdapter(command)
             m_dataTable = New DataTable()
-            oda.Fill(m_dataTable)
-            m_connection.Close()
+            Try
+                oda.Fill(m_dataTable)
+            Finally
+                m_connection.Close()
+            End Try
         Else
             QueryDefault()
         End If
