@@ -37,6 +37,14 @@ Public Class BookmarkTests
     End Sub
 
     <Fact>
+    Public Sub ADescriptionWithOneSeparatorKeepsTheTextBeforeIt()
+        Dim b As New Bookmark
+        b.Read(Row("Shop;;;3", "1"))
+        Assert.Equal("Shop", b.Description)
+        Assert.Equal(3, b.GridRowIndex)
+    End Sub
+
+    <Fact>
     Public Sub ChromeBookmarksBarIsReadUpToItsFirstFolder()
         Dim file = Path.GetTempFileName()
         IO.File.WriteAllText(file, "{ ""roots"": { ""bookmark_bar"": { ""children"": [ " &
@@ -47,5 +55,16 @@ Public Class BookmarkTests
         Dim marks = CType(read.Invoke(New ChromeBookmarks, {file}), List(Of Bookmark))
         Assert.Equal({"Example", "Other"}, marks.Select(Function(b) b.Description))
         Assert.Equal({"http://a.example/", "http://b.example/x"}, marks.Select(Function(b) b.Url))
+    End Sub
+
+    <Fact>
+    Public Sub ChromeBookmarksOfOtherFoldersAreLeftOut()
+        Dim file = Path.GetTempFileName()
+        IO.File.WriteAllText(file, "{ ""roots"": { ""bookmark_bar"": { ""children"": [ " &
+            "{ ""name"": ""Example"", ""type"": ""url"", ""url"": ""http://a.example/"" } ], ""name"": ""Bar"" }, " &
+            """other"": { ""children"": [ { ""name"": ""Elsewhere"", ""type"": ""url"", ""url"": ""http://c.example/"" } ] } } }")
+        Dim read = GetType(ChromeBookmarks).GetMethod("ReadJSONDataFromFile", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim marks = CType(read.Invoke(New ChromeBookmarks, {file}), List(Of Bookmark))
+        Assert.Equal({"Example"}, marks.Select(Function(b) b.Description))
     End Sub
 End Class

@@ -33,6 +33,16 @@ Public Class StartPageTests
     End Sub
 
     <Fact>
+    Public Sub ATileShowsItsDescriptionAsWritten()
+        Dim doc = Template()
+        Dim gallery = doc.SelectSingleNode("//table[@class='gallery']")
+        Dim site As New EmptyPageShortcut With {.m_url = "a.example/", .m_imageUrl = "data:image/png;base64,AAAA",
+                                                .m_icon = "data:image/png;base64,BBBB", .m_description = "Tom & Jerry"}
+        Run("ProcessGalleryNode", doc, gallery.SelectSingleNode("tr/td"), site)
+        Assert.Equal("Tom & Jerry", gallery.SelectSingleNode("tr/td/div/a/div/div").InnerText)
+    End Sub
+
+    <Fact>
     Public Sub WithoutVisitedSitesTheTilesAreTakenOut()
         Dim gallery = Template().SelectSingleNode("//table[@class='gallery']")
         Run("RemoveUnusedGalleryNodes", 0, gallery)
