@@ -33,7 +33,7 @@ Public Class BookmarksPanelLogic
         Dim url As String = webView.Url
         ' The grid position comes from the current count, with 5 columns per row. With 7 bookmarks
         ' the new one is placed at row 1, column 2.
-        Dim description As String = Bookmark.BuildDescriptionString(webView.Title, (m_bookmarks.Count \ 5), (m_bookmarks.Count Mod 5))
+        Dim description As String = Bookmark.BuildDescriptionString(webView.Title, (m_bookmarks.Count \ BookmarksWindow.columnsNumber), (m_bookmarks.Count Mod BookmarksWindow.columnsNumber))
         ' A negative zoom marks a row as a bookmark rather than a favorite; GetBookmarks loads
         ' only rows whose Zoom starts with "-". A zoom factor of 1.25 is stored as -125.
         Dim zoom As Double = -webView.ZoomFactor * 100
@@ -74,7 +74,7 @@ Public Class BookmarksPanelLogic
     ''' </summary>
     Private Sub Add(ByVal item As Bookmark)
         Dim url As String = item.Url
-        Dim description As String = Bookmark.BuildDescriptionString(item.Description, (m_bookmarks.Count \ 5), (m_bookmarks.Count Mod 5))
+        Dim description As String = Bookmark.BuildDescriptionString(item.Description, (m_bookmarks.Count \ BookmarksWindow.columnsNumber), (m_bookmarks.Count Mod BookmarksWindow.columnsNumber))
         Dim zoom As Integer = -100
         Dim scrollX As String = 0
         Dim scrollY As String = 0
@@ -171,8 +171,8 @@ Public Class BookmarksPanelLogic
             Next
             If needInit Then
                 For n = 0 To m_bookmarks.Count - 1
-                    m_bookmarks(n).GridRowIndex = (n \ 5)
-                    m_bookmarks(n).GridColIndex = (n Mod 5)
+                    m_bookmarks(n).GridRowIndex = (n \ BookmarksWindow.columnsNumber)
+                    m_bookmarks(n).GridColIndex = (n Mod BookmarksWindow.columnsNumber)
                 Next
             End If
         End If
@@ -212,18 +212,18 @@ Public Class BookmarksPanelLogic
 
         Dim pFound As Boolean = False
         ' Raw index = row * 5 + col; row 1, column 3 gives 8.
-        Dim rawIndexPrev = (r1 * 5) + c1
+        Dim rawIndexPrev = (r1 * BookmarksWindow.columnsNumber) + c1
         For Each b As Bookmark In m_bookmarks
             If b.Idx = _previousId Then
-                b.GridRowIndex = (m_bookmarks.Count - 1) \ 5
-                b.GridColIndex = (m_bookmarks.Count - 1) Mod 5
+                b.GridRowIndex = (m_bookmarks.Count - 1) \ BookmarksWindow.columnsNumber
+                b.GridColIndex = (m_bookmarks.Count - 1) Mod BookmarksWindow.columnsNumber
                 pFound = True
             Else
-                Dim rawIndex = (b.GridRowIndex * 5) + b.GridColIndex
+                Dim rawIndex = (b.GridRowIndex * BookmarksWindow.columnsNumber) + b.GridColIndex
                 If rawIndex > rawIndexPrev Then
                     rawIndex -= 1
-                    b.GridRowIndex = rawIndex \ 5
-                    b.GridColIndex = rawIndex Mod 5
+                    b.GridRowIndex = rawIndex \ BookmarksWindow.columnsNumber
+                    b.GridColIndex = rawIndex Mod BookmarksWindow.columnsNumber
                 End If
             End If
         Next
@@ -348,18 +348,18 @@ Public Class BookmarksPanelLogic
 
         ' Raw index of the deleted cell; later cells each move back by one. For example, row 1,
         ' column 0 (raw 5) becomes row 0, column 4.
-        Dim rawIndex As Integer = deleted.GridRowIndex * 5 + deleted.GridColIndex
+        Dim rawIndex As Integer = deleted.GridRowIndex * BookmarksWindow.columnsNumber + deleted.GridColIndex
 
         'pretend that it does not exist anymore
         For Each b As Bookmark In m_bookmarks
             If b.OrderIndex > deleted.OrderIndex Then
                 b.OrderIndex = b.OrderIndex - 1
             End If
-            Dim rawIndexB As Integer = b.GridRowIndex * 5 + b.GridColIndex
+            Dim rawIndexB As Integer = b.GridRowIndex * BookmarksWindow.columnsNumber + b.GridColIndex
             If rawIndexB > rawIndex Then
                 rawIndexB = rawIndexB - 1
-                b.GridRowIndex = rawIndexB \ 5
-                b.GridColIndex = rawIndexB Mod 5
+                b.GridRowIndex = rawIndexB \ BookmarksWindow.columnsNumber
+                b.GridColIndex = rawIndexB Mod BookmarksWindow.columnsNumber
             End If
             b.Save()
         Next
@@ -473,36 +473,36 @@ Public Class BookmarksPanelLogic
         Dim _dummyId As Integer = param.ID
         Dim r1 As Integer = param.RowIndex
         Dim c1 As Integer = param.ColIndex
-        Dim pRawIndexPrev As Integer = (r1 * 5) + c1
+        Dim pRawIndexPrev As Integer = (r1 * BookmarksWindow.columnsNumber) + c1
         If (pRawIndexPrev = newOrder) Then
             Exit Sub
         End If
         If (newOrder = -1) Then
             MoveBookmarkToLastPlaceInGrid(_dummyId, r1, c1)
         Else
-            Dim r2 As Integer = newOrder \ 5
-            Dim c2 As Integer = newOrder Mod 5
+            Dim r2 As Integer = newOrder \ BookmarksWindow.columnsNumber
+            Dim c2 As Integer = newOrder Mod BookmarksWindow.columnsNumber
             Dim _dummyId2 As Integer = GetBookmarkIdByCoords(r2, c2)
 
             If pRawIndexPrev > newOrder Then
                 For Each b As Bookmark In m_bookmarks
-                    Dim rawIndex As Integer = b.GridRowIndex * 5 + b.GridColIndex
+                    Dim rawIndex As Integer = b.GridRowIndex * BookmarksWindow.columnsNumber + b.GridColIndex
                     If ((rawIndex >= newOrder) And (rawIndex < pRawIndexPrev)) Then
                         rawIndex = rawIndex + 1
-                        b.GridRowIndex = rawIndex \ 5
-                        b.GridColIndex = rawIndex Mod 5
+                        b.GridRowIndex = rawIndex \ BookmarksWindow.columnsNumber
+                        b.GridColIndex = rawIndex Mod BookmarksWindow.columnsNumber
                     End If
                 Next
 
             Else
                 For Each b As Bookmark In m_bookmarks
-                    Dim rawIndex As Integer = b.GridRowIndex * 5 + b.GridColIndex
+                    Dim rawIndex As Integer = b.GridRowIndex * BookmarksWindow.columnsNumber + b.GridColIndex
                     ' Moving right: cells in (previous, new] move back one to fill the vacated
                     ' cell.
                     If ((rawIndex > pRawIndexPrev) And (rawIndex <= newOrder)) Then
                         rawIndex = rawIndex - 1
-                        b.GridRowIndex = rawIndex \ 5
-                        b.GridColIndex = rawIndex Mod 5
+                        b.GridRowIndex = rawIndex \ BookmarksWindow.columnsNumber
+                        b.GridColIndex = rawIndex Mod BookmarksWindow.columnsNumber
                     End If
                 Next
             End If

@@ -50,7 +50,7 @@ Public Class BookmarksWindow
             bookmarksGrid.RowDefinitions.Add(row)
         Next
 
-        For colIndex As Integer = 0 To 5 - 1 Step 1
+        For colIndex As Integer = 0 To columnsNumber - 1 Step 1
             Dim col As New ColumnDefinition()
             col.Width = New GridLength(bookMarkWidth)
             bookmarksGrid.ColumnDefinitions.Add(col)
