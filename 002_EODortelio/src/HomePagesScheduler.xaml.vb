@@ -501,8 +501,6 @@ Partial Public Class HomePagesScheduler
 
         If lstFavoritesMouseIsDownOnListBoxItem Then
             If lstFavorites.SelectedItem Is Nothing Then Exit Sub
-            Dim tmpUri As New System.Uri("pack://application:,,,/Resources/dragIcon.cur")
-            Dim tmpImage As New System.Windows.Controls.Image() With {.Source = New System.Windows.Media.Imaging.BitmapImage(tmpUri)}
             Me.Cursor = New System.Windows.Input.Cursor(New IO.MemoryStream(My.Resources.DragIcon))
 
             ' Get the items to be dragged

@@ -210,10 +210,7 @@ Module ImageTools
 
     Public Function LoadSystemDrawingImageFromFile(fileName As String) As Image
         Dim img As Image
-        Dim fs As FileStream
-        fs = System.IO.File.OpenRead(fileName)
         img = Image.FromStream(New MemoryStream(File.ReadAllBytes(fileName)))
-        fs.Close()
         Return img
     End Function
 
