@@ -347,7 +347,7 @@ Public Class InputFields
 
         Dim mycommand As New OleDbCommand(strSQL, connection)
         mycommand.Parameters.AddWithValue("@Domain", Trim(m_webControl.Domain))
-        mycommand.Parameters.AddWithValue("@FieldName", If(Trim(elem.id) = "", Trim(elem.name), Trim(elem.id)))
+        mycommand.Parameters.AddWithValue("@FieldName", elem.FieldKey())
         Dim reader As OleDbDataReader = mycommand.ExecuteReader
         If reader.HasRows Then
             If reader.Read() Then
@@ -371,7 +371,7 @@ Public Class InputFields
 
         Dim mycommand As New OleDbCommand(strSQL, connection)
         mycommand.Parameters.AddWithValue("@Domain", Trim(m_webControl.Domain))
-        mycommand.Parameters.AddWithValue("@FieldName", If(Trim(elem.id) = "", Trim(elem.name), Trim(elem.id)))
+        mycommand.Parameters.AddWithValue("@FieldName", elem.FieldKey())
         Dim reader As OleDbDataReader = mycommand.ExecuteReader
         If reader.HasRows Then
             If reader.Read() Then
@@ -697,7 +697,7 @@ Public Class InputFields
                 ' A field is saved only when domain, name and value are non-empty, and its row is
                 ' keyed by its id, or by its name when the id is empty.
                 If Trim(strDomain) > "" And Trim(ctrl.name) > "" And Trim(ctrl.value) > "" Then
-                    Dim sFieldKey As String = If(Trim(ctrl.id) = "", Trim(ctrl.name), Trim(ctrl.id))
+                    Dim sFieldKey As String = ctrl.FieldKey()
                     myCommand.CommandText = "select FieldID from SavedFields where [Domain]=? and [FieldName]=? and [TextValue]=?;"
                     myCommand.Parameters.Clear()
                     myCommand.Parameters.AddWithValue("@Domain", Trim(strDomain))
@@ -832,5 +832,12 @@ Public Class InputField
     Public m_right As String = ""
     Public m_bottom As String = ""
     Public m_justActivated As Boolean = False
+
+    ''' <summary>
+    ''' The key its saved values are stored under: the id, or the name when the id is empty.
+    ''' </summary>
+    Public Function FieldKey() As String
+        Return If(Trim(id) = "", Trim(name), Trim(id))
+    End Function
 
 End Class
