@@ -195,10 +195,7 @@ Public Class DBHandler
 			Return result
 		Catch ex As System.Exception
 			pError = ex
-			If cmd IsNot Nothing Then
-				If cmd.Transaction IsNot Nothing AndAlso cmd.Transaction.Connection IsNot Nothing Then cmd.Transaction.Rollback()
-				cmd.Connection.Close()
-			End If
+			RollBackAndClose(cmd)
 			Return -1
 		End Try
 	End Function
@@ -252,10 +249,7 @@ Public Class DBHandler
 			Return result
 		Catch ex As System.Exception
 			pError = ex
-			If cmd IsNot Nothing Then
-				If cmd.Transaction IsNot Nothing AndAlso cmd.Transaction.Connection IsNot Nothing Then cmd.Transaction.Rollback()
-				cmd.Connection.Close()
-			End If
+			RollBackAndClose(cmd)
 			Return -1
 		End Try
 	End Function
@@ -765,6 +759,16 @@ Public Class DBHandler
 		End Try
 	End Function
 #End Region
+	''' <summary>
+	''' After a failed save: rolls back a transaction still pending on cmd and closes its connection.
+	''' </summary>
+	Private Shared Sub RollBackAndClose(ByVal cmd As OleDbCommand)
+		If cmd IsNot Nothing Then
+			If cmd.Transaction IsNot Nothing AndAlso cmd.Transaction.Connection IsNot Nothing Then cmd.Transaction.Rollback()
+			cmd.Connection.Close()
+		End If
+	End Sub
+
 	''' <summary>
 	''' Opens a new connection on every call, and the caller must close cmd.Connection. On failure
 	''' it sets pError and returns Nothing. The caller's next use of cmd then throws, and its Catch
