@@ -261,7 +261,12 @@ Partial Public Class MainWindow : Inherits System.Windows.Window : Implements IM
     Private Sub WebView_RequestPermissions(ByVal sender As Object, ByVal e As RequestPermissionEventArgs)
 
 
-        e.Allow() 'this avoids the hint on the top of the webview, to authorize websites to do: record, access mic, camera etc. - subscription services functions in video chats.
+        ' The user decides here, instead of in the hint on the top of the webview, whether the website may record, access mic, camera etc. (video chats).
+        If MessageBox.Show("This website asks for permission to use your camera, microphone or other devices. Allow it?", App.Name, MessageBoxButton.YesNo, MessageBoxImage.Question) = MessageBoxResult.Yes Then
+            e.Allow()
+        Else
+            e.Deny()
+        End If
 
     End Sub
 

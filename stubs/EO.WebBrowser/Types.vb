@@ -290,6 +290,9 @@ Namespace EO.WebBrowser
 
         Public Sub Allow()
         End Sub
+
+        Public Sub Deny()
+        End Sub
     End Class
 
     Public Class BeforeRequestLoadEventArgs
