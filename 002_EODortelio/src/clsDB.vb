@@ -67,10 +67,10 @@ Public Class clsDB
 
     ''' <summary>
     ''' Every value is sent as its ToString() text. OLE DB fills placeholders by position, not by
-    ''' name, so the order in which the table is enumerated decides the binding. A Nothing table
-    ''' returns 0 without opening a connection.
+    ''' name, so the entries must be added in the order of the placeholders (an ordered dictionary).
+    ''' A Nothing table returns 0 without opening a connection.
     ''' </summary>
-    Public Function InsertWithHtPara(strSQL As String, Optional htPara As Hashtable = Nothing) As Integer
+    Public Function InsertWithHtPara(strSQL As String, Optional htPara As IDictionary = Nothing) As Integer
         Dim conn As OleDb.OleDbConnection = Nothing
         Dim result As Integer = 0
         Try

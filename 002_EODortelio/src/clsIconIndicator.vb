@@ -21,7 +21,7 @@ Public Class clsIconIndicator
         End If
 
         Dim strSql As String = "INSERT INTO [ReservedWebsiteVisualIdentificator] ([Domain], [Icon]) VALUES (@Domain, @Icon)"
-        Dim htPara As Hashtable = New Hashtable()
+        Dim htPara As Collections.Specialized.OrderedDictionary = New Collections.Specialized.OrderedDictionary()
         htPara.Add("@Domain", Domain)
         htPara.Add("@Icon", ImageTools.ImageToBase64String(Icon))
         Dim result As Integer = _db.InsertWithHtPara(strSql, htPara)
