@@ -45,7 +45,7 @@ Public Class EditBookmarkWindow
             End If
         Else
             If App.Instance.m_bookmarksLogic.CheckBookmarkExistingByAddress(txtAddress.Text) Then
-                App.Instance.m_bookmarksLogic.DeteleBookmark(m_address, m_description)
+                App.Instance.m_bookmarksLogic.DeteleBookmark(App.Instance.m_bookmarksLogic.Bookmarks.Find(Function(b) b.Url = txtAddress.Text).Idx)
             End If
             App.Instance.m_bookmarksLogic.UpdateValues(m_address, m_description, txtAddress.Text, txtName.Text)
         End If
