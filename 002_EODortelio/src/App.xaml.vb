@@ -485,7 +485,7 @@ Public Class App
         For Each mth As String In oMonthsList
             If str.StartsWith(mth) Then
                 Dim iMonth As Integer = oMonthsList.IndexOf(mth) + 1
-                Dim iDay As Integer = Integer.Parse(str.Substring(mth.Length + 1, 2))
+                Dim iDay As Integer = Integer.Parse(str.Substring(mth.Length + 1, 2).TrimEnd("-"c))
                 Dim iYear As Integer = Integer.Parse(str.Substring(str.Length - 4, 4))
                 dtm = New DateTime(iYear, iMonth, iDay)
                 Exit For
