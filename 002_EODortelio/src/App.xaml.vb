@@ -171,7 +171,8 @@ Public Class App
         CreateRegistrySubKeys(m_exePath)
 
         EO.WebEngine.Engine.CleanUpCacheFolders(CType(0, EO.WebEngine.CacheFolderCleanUpPolicy))
-        EO.WebEngine.Engine.Default.Options.RemoteDebugPort = 1234
+        ' 0: no remote debugging port, so no other process can take control of the pages.
+        EO.WebEngine.Engine.Default.Options.RemoteDebugPort = 0
 
         EO.WebEngine.Engine.Default.Options.RegisterCustomSchemes(New String() {"sample"})
         Dim strVersion As String = modMain.GetUrlSource("http://downloads.example/files/Version_For_User_Agent.txt", ex)
