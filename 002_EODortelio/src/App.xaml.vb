@@ -434,10 +434,10 @@ Public Class App
         key.SetValue("", "GALNENEX", RegistryValueKind.String)
 
         key = Registry.CurrentUser.CreateSubKey("Software\Classes\GALNENEX\shell\(Default)")
-        key.SetValue("", exePath + " ""%l"" ", RegistryValueKind.String)
+        key.SetValue("", """" + exePath + """ ""%l"" ", RegistryValueKind.String)
 
         key = Registry.CurrentUser.CreateSubKey("Software\Classes\GALNENEX\shell\open\command")
-        key.SetValue("", exePath + " ""%l"" ", RegistryValueKind.String)
+        key.SetValue("", """" + exePath + """ ""%l"" ", RegistryValueKind.String)
     End Sub
 
     Private Sub SetDirectoryVariables(ByVal strAppData As String)
