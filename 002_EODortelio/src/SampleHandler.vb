@@ -165,9 +165,9 @@ Public Class SampleHandler
             ' Rewrite the page.
             page = beforeTag
             Const script As String = _
-            "<script src=""//ajax.googleapis.com/ajax/libs/jquery/1.10.2/jquery.min.js""></script>" _
-            + "<script src=""http://www.appelsiini.net/projects/lazyload/jquery.lazyload.js""></script>" _
-            + "<script src=""http://www.appelsiini.net/js/demo.js""></script>" _
+            "<script src=""https://ajax.googleapis.com/ajax/libs/jquery/1.10.2/jquery.min.js""></script>" _
+            + "<script src=""https://www.appelsiini.net/projects/lazyload/jquery.lazyload.js""></script>" _
+            + "<script src=""https://www.appelsiini.net/js/demo.js""></script>" _
             + "<script type=""text/javascript"" charset=""utf-8"">" _
             + "$(function() {" _
             + "$(""img.lazy"").lazyload();" _
