@@ -885,6 +885,7 @@ Partial Public Class MainWindow
         Dim myHttpWebRequest As HttpWebRequest = DirectCast(asynchronousResult.AsyncState, HttpWebRequest)
         ' End the operation
         Dim streamResponse As Stream = myHttpWebRequest.EndGetRequestStream(asynchronousResult)
+        streamResponse.Close()
     End Sub
 
 #Region "Set popups position on screen"
